@@ -2,8 +2,6 @@ Imports System.Text.RegularExpressions
 
 Partial Module Definition
 
-    Friend Const OneDriveFolderPath = "\OneDrive - Example Firm"
-    Friend NoRevDescription As String
 
     Friend Sub 特許出願用ファイルを出力する()
 

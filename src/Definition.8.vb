@@ -10,7 +10,6 @@ Partial Module Definition
     Friend Const 正規括弧forRegEx As String = "[（）＜＞『』「」［］\(\)\<\>\[\]]"
     Friend Const 正規半角変換 As String = "[０-９ａ-ｚＡ-Ｚ／－．]"
     Friend Const 正規全角変換 As String = "[0-9a-zA-Z/\-.]"
-    Friend PreDescriptionThisaddin As String
     Friend Sub ResetEditTime()
         If objApp Is Nothing Then objApp = Globals.ThisAddIn.Application
         objDoc = objApp.ActiveDocument
