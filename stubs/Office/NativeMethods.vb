@@ -67,7 +67,7 @@ Public NotInheritable Class NativeMethods
 
     Public Shared Function GetFocus() As IntPtr
         ' A form of the add-in that has focus is the focused window; else the host's Word window.
-        Dim f = Form.ActiveForm
+        Dim f = System.Windows.Forms.Form.ActiveForm
         If f IsNot Nothing AndAlso f.ContainsFocus Then Return f.Handle
         Return FocusWindow
     End Function

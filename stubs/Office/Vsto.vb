@@ -116,6 +116,13 @@ Namespace Microsoft.Office.Tools
         Public ReadOnly Property AddIn As AddInBase
         Public ReadOnly Property Factory As Word.ApplicationFactory
 
+        ''' <summary>The ribbons the runtime created for the add-in.</summary>
+        Public ReadOnly Property Ribbons As IList(Of Ribbon.RibbonBase)
+            Get
+                Return Factory.GetRibbonFactory().Ribbons.AsReadOnly()
+            End Get
+        End Property
+
         Public Sub New(asm As Assembly, app As Microsoft.Office.Interop.Word.Application)
             Factory = New Word.ApplicationFactory(app)
             Dim addInType = asm.GetTypes().First(Function(t) t.GetCustomAttributes(GetType(Microsoft.VisualStudio.Tools.Applications.Runtime.StartupObjectAttribute), False).Length > 0)

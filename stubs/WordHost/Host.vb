@@ -1,0 +1,334 @@
+' The host: a stand-in for Word itself. It starts the Word object model stand-in, loads the add-in
+' as the VSTO runtime does, opens a document and performs the user's actions given on the command
+' line, then prints the state and quits Word through the ribbon's Close.
+'   WordHost.exe DOCUMENT [ACTION]...   (see README.md for the actions)
+Imports System.Drawing
+Imports System.Reflection
+Imports Microsoft.Office.Interop.Word
+Imports Microsoft.Office.Tools.Ribbon
+Imports WinApp = System.Windows.Forms.Application
+
+Public Module Host
+
+    Private app As Microsoft.Office.Interop.Word.Application
+    Private runtime As Microsoft.Office.Tools.AddInRuntime
+    Private ReadOnly actions As New Queue(Of String)
+    Private ReadOnly answers As New Queue(Of String)
+    Private running As Integer
+    Private lastActivity As DateTime = DateTime.Now
+    Private waitUntil As DateTime = DateTime.Now
+    Private dialogSeen As New Dictionary(Of Form, DateTime)
+    Private Const Settle As Integer = 300
+    Private Const DialogTimeout As Integer = 1500
+
+    Private ReadOnly KeyCodes As New Dictionary(Of String, Integer)(StringComparer.OrdinalIgnoreCase) From {
+        {"Enter", &HD}, {"Back", &H8}, {"Tab", &H9}, {"Escape", &H1B}, {"Space", &H20}, {"Delete", &H2E},
+        {"Left", &H25}, {"Up", &H26}, {"Right", &H27}, {"Down", &H28}, {"Home", &H24}, {"End", &H23},
+        {"Ctrl", &H11}, {"Shift", &H10}, {"Alt", &H12}, {"Insert", &H2D}}
+
+    <STAThread>
+    Public Function Main(args As String()) As Integer
+        If args.Length < 1 Then
+            Console.WriteLine("usage: WordHost.exe DOCUMENT [ACTION]...")
+            Return 2
+        End If
+        Console.OutputEncoding = System.Text.Encoding.UTF8
+        WinApp.SetUnhandledExceptionMode(UnhandledExceptionMode.CatchException)
+        AddHandler WinApp.ThreadException, Sub(s, e) Report(e.Exception)
+        Dim ctx As New Form()
+        Dim h = ctx.Handle
+        System.Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+        app = New Microsoft.Office.Interop.Word.Application()
+        NativeMethods.KeyTarget = AddressOf WordWindowKey
+        Try
+            runtime = New Microsoft.Office.Tools.AddInRuntime(GetType(WordAddIn1.ThisAddIn).Assembly, app)
+        Catch ex As Exception
+            Report(ex)
+        End Try
+        actions.Enqueue("open=" & args(0))
+        For Each a In args.Skip(1)
+            actions.Enqueue(a)
+        Next
+        Dim timer As New Timer With {.Interval = 50}
+        AddHandler timer.Tick, AddressOf Tick
+        timer.Start()
+        WinApp.Run()
+        timer.Stop()
+        Return 0
+    End Function
+
+    Private Sub Report(ex As Exception)
+        Console.WriteLine("[exception] " & ex.GetType().Name & ": " & ex.Message)
+        Dim st = If(ex.StackTrace, "").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).Take(6)
+        For Each l In st
+            Console.WriteLine("    " & l.Trim())
+        Next
+    End Sub
+
+    ''' <summary>Runs the next action when the add-in's work has settled; answers dialogs.</summary>
+    Private Sub Tick(sender As Object, e As EventArgs)
+        Dim modal = WinApp.OpenForms.Cast(Of Form)().Where(Function(f) f.Visible AndAlso f.Modal).LastOrDefault()
+        If modal IsNot Nothing Then
+            If Not dialogSeen.ContainsKey(modal) Then
+                dialogSeen(modal) = DateTime.Now
+                Console.WriteLine("[dialog] " & modal.Text & ": " & DialogText(modal))
+            End If
+            If actions.Count > 0 AndAlso actions.Peek().StartsWith("answer=") Then
+                Answer(modal, actions.Dequeue().Substring(7))
+                Return
+            End If
+            ' A pick list or other form of the add-in takes the next key or mouse action.
+            If actions.Count > 0 AndAlso Not IsMessageBox(modal) AndAlso DateTime.Now > waitUntil Then
+                RunNext()
+                Return
+            End If
+            If (DateTime.Now - dialogSeen(modal)).TotalMilliseconds > DialogTimeout AndAlso DateTime.Now > waitUntil Then
+                Answer(modal, "")
+            End If
+            Return
+        End If
+        If running > 0 OrElse DateTime.Now < waitUntil Then Return
+        If (DateTime.Now - lastActivity).TotalMilliseconds < Settle Then Return
+        If actions.Count = 0 Then
+            Finish()
+            Return
+        End If
+        RunNext()
+    End Sub
+
+    Private Sub RunNext()
+        Dim a = actions.Dequeue()
+        running += 1
+        Try
+            Perform(a)
+        Catch ex As Exception
+            Report(ex)
+        Finally
+            running -= 1
+            lastActivity = DateTime.Now
+            FocusWord()
+        End Try
+    End Sub
+
+    Private Function IsMessageBox(f As Form) As Boolean
+        Return f.GetType().Name.Contains("MessageBox")
+    End Function
+
+    Private Function DialogText(f As Form) As String
+        Dim fld = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+        If fld IsNot Nothing Then Return CStr(fld.GetValue(f))
+        Return String.Join(" ", f.Controls.Cast(Of Control)().Where(Function(c) TypeOf c Is Label).Select(Function(c) c.Text))
+    End Function
+
+    ''' <summary>Closes a dialog with the named button (Yes, No, OK, Cancel); the default one when empty.</summary>
+    Private Sub Answer(f As Form, name As String)
+        Dim buttons = AllControls(f).OfType(Of Button)().ToList()
+        Dim b = buttons.FirstOrDefault(Function(x) String.Equals(x.DialogResult.ToString(), name, StringComparison.OrdinalIgnoreCase))
+        If b Is Nothing AndAlso name = "" Then b = If(TryCast(f.AcceptButton, Button), buttons.FirstOrDefault())
+        Console.WriteLine("[dialog] answered " & If(b Is Nothing, "(closed)", b.DialogResult.ToString()))
+        If b IsNot Nothing Then
+            f.DialogResult = b.DialogResult
+            b.PerformClick()
+        Else
+            f.Close()
+        End If
+        lastActivity = DateTime.Now
+    End Sub
+
+    Private Function AllControls(c As Control) As IEnumerable(Of Control)
+        Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(AllControls(x)))
+    End Function
+
+    Private Sub FocusWord()
+        If app.Documents.Count > 0 Then NativeMethods.FocusWindow = New IntPtr(app.ActiveWindow.Hwnd)
+    End Sub
+
+    Private Sub Perform(action As String)
+        Dim i = action.IndexOf("="c)
+        Dim verb = If(i < 0, action, action.Substring(0, i))
+        Dim arg = If(i < 0, "", action.Substring(i + 1))
+        Select Case verb
+            Case "open"
+                app.Documents.Open(IO.Path.GetFullPath(arg))
+            Case "click"
+                ClickControl(arg)
+            Case "type"
+                For Each ch In arg
+                    TypeChar(ch)
+                Next
+            Case "key"
+                PressChord(arg)
+            Case "select"
+                Dim p = arg.Split("-"c)
+                MouseSelect(CInt(p(0)), CInt(p(1)))
+            Case "click-at"
+                MouseSelect(CInt(arg), CInt(arg))
+            Case "dblclick-at"
+                MouseSelect(CInt(arg), CInt(arg))
+                NativeMethods.SendMouse(NativeMethods.WM_LBUTTONDBLCLK, PointAt(CInt(arg)))
+                app.UserDoubleClick(CInt(arg))
+                NativeMethods.SendMouse(NativeMethods.WM_LBUTTONUP, PointAt(CInt(arg)))
+            Case "track"
+                app.ActiveDocument.TrackRevisions = (arg = "on")
+            Case "save"
+                app.ActiveDocument.Save()
+            Case "saveas"
+                app.ActiveDocument.SaveAs2(IO.Path.GetFullPath(arg))
+            Case "close"
+                app.ActiveDocument.Close()
+            Case "wait"
+                waitUntil = DateTime.Now.AddMilliseconds(CInt(arg))
+            Case "answer"
+                Console.WriteLine("[dialog] none open for answer=" & arg)
+            Case "shot"
+                Dim p = Process.Start("import", "-window root """ & IO.Path.GetFullPath(arg) & """")
+                p.WaitForExit()
+            Case "print"
+                PrintState()
+            Case Else
+                Console.WriteLine("[host] unknown action: " & action)
+        End Select
+    End Sub
+
+    Private Function PointAt(pos As Integer) As Point
+        Return New Point(10 + pos Mod 40 * 12, 10 + pos \ 40 * 18)
+    End Function
+
+    Private Sub MouseSelect(s As Integer, e As Integer)
+        NativeMethods.SendMouse(NativeMethods.WM_LBUTTONDOWN, PointAt(s))
+        app.UserSelect(s, e)
+        NativeMethods.SendMouse(NativeMethods.WM_LBUTTONUP, PointAt(e))
+    End Sub
+
+    ''' <summary>A key press per character: its own virtual key where a key has one, VK_PROCESSKEY
+    ''' for what the IME commits.</summary>
+    Private Sub TypeChar(ch As Char)
+        Dim vk As Integer
+        If ch >= "a"c AndAlso ch <= "z"c Then
+            vk = AscW(Char.ToUpperInvariant(ch))
+        ElseIf (ch >= "A"c AndAlso ch <= "Z"c) OrElse (ch >= "0"c AndAlso ch <= "9"c) OrElse ch = " "c Then
+            vk = AscW(ch)
+        Else
+            vk = &HE5
+        End If
+        NativeMethods.SendKey(vk, True, ch)
+        NativeMethods.SendKey(vk, False, ch)
+        WinApp.DoEvents()
+    End Sub
+
+    Private Sub PressChord(chord As String)
+        Dim parts = chord.Split("+"c)
+        Dim codes = parts.Select(Function(p) If(KeyCodes.ContainsKey(p), KeyCodes(p), AscW(Char.ToUpperInvariant(p(0))))).ToList()
+        For Each c In codes
+            NativeMethods.SendKey(c, True)
+        Next
+        For Each c In Enumerable.Reverse(codes)
+            NativeMethods.SendKey(c, False)
+        Next
+        WinApp.DoEvents()
+    End Sub
+
+    Private Function Held(vk As Integer) As Boolean
+        Return (NativeMethods.GetKeyState(vk) And &H8000) <> 0
+    End Function
+
+    ''' <summary>What the Word window does with a key that no hook swallowed.</summary>
+    Private Sub WordWindowKey(vk As Integer, down As Boolean, ch As Char)
+        If Not down OrElse app.Documents.Count = 0 Then Return
+        Dim sel = app.Selection
+        Dim ctrl = Held(&H11), shift = Held(&H10), alt = Held(&H12)
+        If ctrl Then
+            Select Case vk
+                Case AscW("C"c) : sel.Copy()
+                Case AscW("X"c) : sel.Cut()
+                Case AscW("V"c) : sel.Paste()
+                Case AscW("Z"c) : app.ActiveDocument.Undo()
+                Case AscW("A"c) : sel.WholeStory() : app.RaiseSelectionChange()
+            End Select
+            Return
+        End If
+        If alt Then Return
+        Dim ext = If(shift, WdMovementType.wdExtend, WdMovementType.wdMove)
+        Select Case vk
+            Case &HD : sel.TypeParagraph()
+            Case &H8 : sel.TypeBackspace()
+            Case &H2E : sel.Delete()
+            Case &H25 : sel.MoveLeft(WdUnits.wdCharacter, 1, ext) : app.RaiseSelectionChange()
+            Case &H27 : sel.MoveRight(WdUnits.wdCharacter, 1, ext) : app.RaiseSelectionChange()
+            Case &H26 : sel.MoveUp(WdUnits.wdLine, 1, ext) : app.RaiseSelectionChange()
+            Case &H28 : sel.MoveDown(WdUnits.wdLine, 1, ext) : app.RaiseSelectionChange()
+            Case &H24 : sel.HomeKey(WdUnits.wdLine, ext) : app.RaiseSelectionChange()
+            Case &H23 : sel.EndKey(WdUnits.wdLine, ext) : app.RaiseSelectionChange()
+            Case &H9 : sel.TypeText(vbTab)
+            Case &H10, &H11, &H12, &H1B
+            Case Else
+                If ch <> Nothing Then sel.TypeText(ch.ToString())
+        End Select
+    End Sub
+
+    Private Iterator Function AllRibbonControls() As IEnumerable(Of (tab As RibbonTab, group As RibbonGroup, ctl As RibbonControl))
+        If runtime Is Nothing Then Return
+        For Each r In runtime.Ribbons
+            For Each t In r.Tabs
+                For Each g In t.Groups
+                    For Each c In g.Items
+                        Yield (t, g, c)
+                    Next
+                Next
+            Next
+        Next
+    End Function
+
+    Private Sub ClickControl(name As String)
+        Dim found = AllRibbonControls().FirstOrDefault(Function(x) x.ctl.Name = name)
+        If found.ctl Is Nothing Then
+            Console.WriteLine("[host] no ribbon control " & name)
+        ElseIf Not (found.tab.Visible AndAlso found.group.Visible AndAlso found.ctl.Visible) Then
+            Console.WriteLine("[host] refused: " & name & " is hidden")
+        ElseIf Not found.ctl.Enabled Then
+            Console.WriteLine("[host] refused: " & name & " is disabled")
+        ElseIf TypeOf found.ctl Is RibbonToggleButton Then
+            DirectCast(found.ctl, RibbonToggleButton).PerformClick()
+        ElseIf TypeOf found.ctl Is RibbonButton Then
+            DirectCast(found.ctl, RibbonButton).PerformClick()
+        End If
+    End Sub
+
+    Private Sub PrintState()
+        Console.WriteLine("== ribbon ==")
+        If runtime IsNot Nothing Then
+            For Each r In runtime.Ribbons
+                For Each t In r.Tabs
+                    Console.WriteLine("tab " & t.Name & " (" & t.Label & ")" & If(t.Visible, "", " hidden"))
+                    If Not t.Visible Then Continue For
+                    For Each g In t.Groups
+                        Console.WriteLine("  group " & g.Name & " (" & g.Label & ")" & If(g.Visible, "", " hidden"))
+                        If Not g.Visible Then Continue For
+                        For Each c In g.Items.Where(Function(x) x.Visible AndAlso Not TypeOf x Is RibbonSeparator)
+                            Dim tb = TryCast(c, RibbonToggleButton)
+                            Console.WriteLine("    " & c.Name & If(tb Is Nothing, "", If(tb.Checked, " [x]", " [ ]")) & " """ & c.Label & """" & If(c.Enabled, "", " disabled"))
+                        Next
+                    Next
+                Next
+            Next
+        End If
+        Console.WriteLine("== documents ==")
+        For Each d As Document In app.Documents
+            Console.WriteLine("-- " & d.FullName & If(d Is app.ActiveDocument, " (active)", ""))
+            Console.WriteLine(d.DescribeState())
+        Next
+    End Sub
+
+    Private Sub Finish()
+        PrintState()
+        Try
+            If runtime IsNot Nothing Then runtime.Shutdown()
+        Catch ex As Exception
+            Report(ex)
+        End Try
+        Console.WriteLine("== quit ==")
+        Console.WriteLine("Word quit " & app.QuitCount & " time(s)")
+        WinApp.Exit()
+    End Sub
+
+End Module
