@@ -1035,6 +1035,30 @@ spend:
         Return クレーム
     End Function
 
+    ''' <summary>
+    ''' Finds each claim's header in NoRevDescription, after the previous claim, and turns its
+    ''' place into Word positions of Description through revmap: 開始 is the 【 of the header, 終了
+    ''' the end of the claim's text, before the breaks and spaces that follow it.
+    ''' </summary>
+    Private Function 各請求項の開始と終了を取得する(クレーム() As クレーム) As クレーム()
+
+        Dim 位置 As Integer
+        ブロックの先頭を取得する(位置, クレーム先頭群, NoRevDescription, True)
+        For i As Integer = 1 To UBound(クレーム)
+            Dim 本体 As String = クレーム(i).本体
+            位置 = InStr(Math.Max(位置, 1), NoRevDescription, Left(本体, InStr(本体, "】")), vbBinaryCompare)
+            If 位置 = 0 Then Exit For
+            Dim 末尾 As Integer = 位置 + Len(本体) - 1
+            Do While 末尾 > 位置 AndAlso Mid(NoRevDescription, 末尾, 1) Like 正規クレーム末尾
+                末尾 -= 1
+            Loop
+            クレーム(i).開始 = revmap(位置) - 1
+            クレーム(i).終了 = revmap(末尾)
+            位置 = 末尾
+        Next
+        Return クレーム
+    End Function
+
 
     ''' <summary>
     ''' Returns the default value, with クレーム番号 0, when no "請求項" follows 開始位置 or when the match lies
@@ -1893,7 +1917,7 @@ ErrTag1:
 
         Dim i As Integer
         For i = 0 To UBound(名称)
-            For Each word In 抽出辞書
+            For Each word As String In 抽出辞書
                 If word.Equals(名称(i).本体, StringComparison.Ordinal) Then
                     名称(i).辞書に登録された名称 = True
                 End If

@@ -358,6 +358,35 @@ Partial Module Assist
     End Sub
 
     ''' <summary>
+    ''' Inserts Insertword at the caret. 入力文字を置き換える makes it replace the character just typed
+    ''' (the 【), and CursorBack leaves the caret before the inserted text, as for a closing 】.
+    ''' </summary>
+    Private Sub 文字を挿入する(ByVal Insertword As String, ByVal CursorBack As Boolean, ByVal 入力文字を置き換える As Boolean)
+
+        IgnoreWindowselectchange = True
+        BusyComp = True
+
+        UndoStart()
+        画面更新を停止する(False)
+
+        Try
+            Dim 挿入終了位置 As Integer = objSelect.End
+            Dim 挿入開始位置 As Integer = If(入力文字を置き換える, 挿入終了位置 - 1, 挿入終了位置)
+            objDoc.Range(挿入開始位置, 挿入終了位置).Text = Insertword
+            Dim カーソル位置 As Integer = If(CursorBack, 挿入開始位置, 挿入開始位置 + Len(Insertword))
+            objDoc.Range(カーソル位置, カーソル位置).Select()
+        Catch
+        End Try
+
+        画面更新を開始する()
+        UndoStop()
+
+        BusyComp = False
+        IgnoreWindowselectchange = False
+
+    End Sub
+
+    ''' <summary>
     ''' Digits from anywhere in the string are joined in order, so 【請求項10】 gives 10. With no digits
     ''' the string stays empty and CInt throws, which leaves the handling to the caller's Catch.
     ''' </summary>

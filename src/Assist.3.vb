@@ -111,6 +111,15 @@ Partial Module Assist
 
     End Function
 
+    ''' <summary>
+    ''' True while Word's Find and Replace dialog, a window of its own, or any other window is in
+    ''' front of the document window, so that the caret is not being typed at in the text.
+    ''' </summary>
+    Friend Function FindDialog() As Boolean
+        Dim 前面 As IntPtr = NativeMethods.GetForegroundWindow()
+        Return 前面 <> IntPtr.Zero AndAlso 前面 <> New IntPtr(objApp.ActiveWindow.Hwnd)
+    End Function
+
     Friend Sub 削除中処理()
         PreArrow = 0
 

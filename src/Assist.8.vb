@@ -263,6 +263,8 @@ JumpMB:
         Call アシスト実行の終了処理を行う()
 
         PreArrow = -1
+        ' A finished paragraph is backed up to the temp file while 自動保存 is on.
+        Call AutoSave()
 
         ' If any background task flag is set, the keyword rebuild is skipped for this keystroke.
         If event1 OrElse event2 OrElse event3 OrElse event4 OrElse event5 Then

@@ -167,7 +167,7 @@ Friend Class Calrolix
             MessageBox.Show("ログインできませんでした", "JalnoTro")
         End If
 
-        Call ボタンのライセンスセット()
+        Call Main.ボタンのライセンスセット()
 
         Dim str1 As String = AESDecrypt(GetSetting("Editor", "Use", "Login"))
         If str1 = "False" Then
@@ -225,7 +225,7 @@ Friend Class Calrolix
                 SaveSetting("Editor", "Run", objDoc.FullName, "Nothing")
             End If
         End If
-        Call ログアウトする()
+        Call Main.ログアウトする()
         If objDoc IsNot Nothing Then
             Call 切り替える(True)
         End If

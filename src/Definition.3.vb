@@ -152,7 +152,7 @@ Partial Module Definition
             Dim SubKeyStr As String() = ResKey.GetSubKeyNames
             ResKey.Close()
 
-            For Each Str In SubKeyStr
+            For Each Str As String In SubKeyStr
                 If Str = RKey2 Then
                     FRet = True
                 End If

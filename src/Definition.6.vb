@@ -404,4 +404,34 @@ Partial Module Definition
         EndProc(True, True, True)
     End Sub
 
+    ''' <summary>
+    ''' Splits the screen into up to four tiled windows on the active document: each call opens one
+    ''' more window until there are four, then each call closes one until one is left again.
+    ''' </summary>
+    Friend Sub WindowDivid()
+        If objApp Is Nothing Then objApp = Globals.ThisAddIn.Application
+        objDoc = objApp.ActiveDocument
+        If objDoc.Windows.Count >= 4 Then WindowIncrease = False
+        If objDoc.Windows.Count <= 1 Then WindowIncrease = True
+        If WindowIncrease Then
+            objDoc.ActiveWindow.NewWindow()
+        Else
+            objDoc.ActiveWindow.Close()
+        End If
+        objApp.Windows.Arrange(Microsoft.Office.Interop.Word.WdArrangeStyle.wdTiled)
+        objSelect = objDoc.ActiveWindow.Selection
+    End Sub
+
+    ''' <summary>
+    ''' Assist and mark mode do not work on a document holding tables or pictures, inline or
+    ''' floating: such a document is refused with a message. 本文 is the text the caller has read.
+    ''' </summary>
+    Friend Function 表や画像がドキュメントにあって使用できないドキュメント(ByVal 本文 As String) As Boolean
+        If objDoc.Tables.Count > 0 OrElse objDoc.InlineShapes.Count > 0 OrElse objDoc.Shapes.Count > 0 Then
+            MsgBox("表や画像があるドキュメントでは使用できません。")
+            Return True
+        End If
+        Return False
+    End Function
+
 End Module

@@ -355,7 +355,7 @@ Partial Module Definition
             If RunAssist Then
                 BusySelectChange = True
                 CursorToNormal()
-                KeyBufferStart()      '文字列置換中の入力をバッファに取り込む
+                KeyHook.KeyBufferStart()      '文字列置換中の入力をバッファに取り込む
                 UndoStart()
                 画面更新を停止する(True)
                 Try
@@ -380,7 +380,7 @@ Partial Module Definition
                 End Try
                 画面更新を開始する()
                 UndoStop()
-                KeyBufferStop(Keys.None)        '文字列置換中に取り込んだバッファをキーボードに入力する
+                KeyHook.KeyBufferStop(Keys.None)        '文字列置換中に取り込んだバッファをキーボードに入力する
                 CursorClear()
                 BusySelectChange = False
             End If

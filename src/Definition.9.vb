@@ -32,7 +32,7 @@ Partial Module Definition
         Dim 旧産業上の利用可能性範囲      As 文書範囲 = 産業上の利用可能性範囲
         Dim 旧課題範囲              As 文書範囲 = 課題範囲
         Dim 図面の説明文字          As String() = 図面文字
-        Dim 旧クレーム文字           As String() = クレーム文字
+        Dim 旧クレーム文字           As String = クレーム文字
 
         If 並列処理する Then
             If eventA = False AndAlso eventB = False AndAlso eventC = False AndAlso eventD = False AndAlso eventE = False Then
@@ -232,10 +232,10 @@ Partial Module Definition
 
 End Module
 
-Class HighLight
+Module HighLight
     'Formを手動で非表示にした場合のイベント
     Friend Delegate Sub フォームを非表示にするEventHandler()
-    Friend Shared Event フォームを非表示にする As フォームを非表示にするEventHandler
+    Friend Event フォームを非表示にする As フォームを非表示にするEventHandler
 
     '*********************************************************************************************
     '
@@ -250,7 +250,7 @@ Class HighLight
     ' 備考          :
     '
     '*********************************************************************************************
-    Friend Shared Sub シェーディングを削除する(ByVal RemoveHighLightColor As Word.WdColor)
+    Friend Sub シェーディングを削除する(ByVal RemoveHighLightColor As Word.WdColor)
         If BusyRemoveShading = False Then
             Dim sth               As Word.Range = objDoc.Range
             If sth IsNot Nothing Then
@@ -305,7 +305,7 @@ Class HighLight
     ' 備考          :
     '
     '*********************************************************************************************
-    Friend Shared Function シェーディングがある(ByVal RemoveHighLightColor As Word.WdColor) As Boolean
+    Friend Function シェーディングがある(ByVal RemoveHighLightColor As Word.WdColor) As Boolean
         Dim sth               As Word.Range
         Try
             sth = objDoc.Range(0, 0)
@@ -335,4 +335,4 @@ Class HighLight
             Return False
         End Try
     End Function
-End Class
+End Module

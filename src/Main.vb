@@ -591,6 +591,45 @@ Friend Class Main
         Definition.EndProc(True, True, True)
     End Sub
 
+    Private Sub 自動半角ボタン_Click() Handles 自動半角ボタン.Click
+        ゾンビプロセスを強制終了する()
+        Definition.StartProc(True, True, False, True)
+        ' The twin of 自動全角ボタン_Click: turning this on clears the full-width toggle and its flag.
+        If 自動半角ボタン.Checked = True Then
+            自動全角ボタン.Checked = False
+            自動半角 = True
+            自動全角 = False
+            SaveSetting("Editor", "Assist", "Width", "Half")
+            Dim rng As Word.Range
+            If Currng.Start = Currng.End Then
+                rng = objDoc.Range()
+            Else
+                rng = Currng
+            End If
+            Assist.英数のみ半角にする(rng)
+        Else
+            SaveSetting("Editor", "Assist", "Width", "")
+            自動半角 = False
+        End If
+        Definition.EndProc(True, True, True)
+    End Sub
+
+    Private Sub 全角ボタン_Click() Handles 全角ボタン.Click
+        ゾンビプロセスを強制終了する()
+        Definition.StartProc(True, True, False, True)
+        Try
+            Dim rng As Word.Range
+            If Currng.Start = Currng.End Then
+                rng = objDoc.Range()
+            Else
+                rng = Currng
+            End If
+            Assist.全角にする(rng)
+        Catch
+        End Try
+        Definition.EndProc(True, True, True)
+    End Sub
+
     Private Sub 半角英数ボタン_Click() Handles 半角英数ボタン.Click
         ゾンビプロセスを強制終了する()
         Definition.StartProc(True, True, False, True)
@@ -942,6 +981,8 @@ Friend Class Main
         If 自動保存ボタン.Checked = True Then
             SaveSetting("Editor", "AutoSave", "AutoSave", "True")
             自動保存ボタンChecked = True
+            ' The first call prepares the backup document; DoAssist keeps it up to date.
+            AutoSave()
         Else
             SaveSetting("Editor", "AutoSave", "AutoSave", "False")
             自動保存ボタンChecked = False

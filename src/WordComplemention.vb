@@ -424,6 +424,60 @@ Module WordComplemention
 
         If TrackBack = True Then objDoc.TrackRevisions = True
     End Sub
+
+    ''' <summary>
+    ''' Puts the chosen sign right after the name just typed (before a paragraph mark just typed)
+    ''' and colours the name. Returns False, leaving the text as it is, when the caret has moved
+    ''' since 選択位置 was read or a sign already follows the caret.
+    ''' </summary>
+    Friend Function 符号をセットする(ByVal 名称 As String, ByVal 符号 As String) As Boolean
+
+        If 選択位置 <> objSelect.End OrElse Mid(Description, 選択位置 + 1, 1) Like "[Ａ-Ｚａ-ｚA-Za-zΑ-Ωα-ω０-９0-9]" Then Return False
+
+        UndoStart()
+        画面更新を停止する(False)
+        Try
+            Dim 挿入位置 = 選択位置
+            If objDoc.Range(挿入位置 - 1, 挿入位置).Text.Equals(vbCr, StringComparison.Ordinal) Then 挿入位置 -= 1
+            objDoc.Range(挿入位置, 挿入位置).Text = 符号
+            objDoc.Range(選択位置 + Len(符号), 選択位置 + Len(符号)).Select()
+            最終挿入符号 = 符号
+            最終挿入位置 = 挿入位置
+            PaintLetter(挿入位置 - Len(名称), 挿入位置 + Len(符号), 名称)
+        Catch
+        End Try
+        画面更新を開始する()
+        UndoStop()
+        Return True
+
+    End Function
+
+    ''' <summary>
+    ''' Completes a sign being typed: the typed part (Consonant) becomes the whole sign, and the
+    ''' name goes before it, less the start of the name that is already typed there.
+    ''' </summary>
+    Friend Sub 名称セット(ByVal 名称 As String, ByVal 符号 As String, ByVal Consonant As String)
+
+        If 選択位置 <> objSelect.End Then Return
+
+        UndoStart()
+        画面更新を停止する(False)
+        Try
+            ' A paragraph mark just typed stays after the completed sign, with the caret after it.
+            Dim 改行 = If(objDoc.Range(選択位置 - 1, 選択位置).Text.Equals(vbCr, StringComparison.Ordinal), 1, 0)
+            Dim 符号開始 = 選択位置 - 改行 - Len(Consonant)
+            Dim 重複 = 名称の重複を検出する(objDoc.Range(符号開始 - Len(名称), 符号開始).Text, 名称)
+            objDoc.Range(符号開始, 選択位置 - 改行).Text = Mid(名称, 重複 + 1) & 符号
+            Dim 終了 = 符号開始 - 重複 + Len(名称 & 符号)
+            objDoc.Range(終了 + 改行, 終了 + 改行).Select()
+            PaintLetter(符号開始 - 重複, 終了, 名称)
+        Catch
+        End Try
+        画面更新を開始する()
+        UndoStop()
+
+    End Sub
+
     Friend Sub 括弧を補完する(ByVal 開き括弧 As String, Optional CursorBack As Boolean = False)
 
         Description = GetDescription()
@@ -487,6 +541,39 @@ Module WordComplemention
         表示候補(SIZE) = Left(表示候補(SIZE), InStr(1, 表示候補(SIZE), "】", vbTextCompare) - 1) & "に示すように、"
 
     End Sub
+
+    ''' <summary>
+    ''' A figure number typed in the embodiments ("図１", "図１２") offers, in the large pick list,
+    ''' each figure of 【図面の簡単な説明】 whose number begins so, as "図１は、" with its description
+    ''' and as "図１に示すように、". The choice replaces the typed figure number. Returns True when
+    ''' the list was offered.
+    ''' </summary>
+    Friend Function 図面の説明の補完をする(ByVal 対象の記号 As String) As Boolean
+
+        If Not (実施形態範囲.開始 < 選択位置 AndAlso 選択位置 < 実施形態範囲.終了) Then Return False
+        If Not Right(対象の記号, 1) Like "[０-９0-9]" Then Return False
+        Dim 番号 = 逆の逆検索で取得する(対象の記号, Len(対象の記号), "[０-９0-9]")
+        Dim 図面番号 = "図" & 番号
+        If Not 対象の記号.EndsWith(図面番号, StringComparison.Ordinal) Then Return False
+
+        Dim 表示候補(-1) As String
+        For i = 0 To UBound(図面文字)
+            ' 図面文字 holds lines such as "【図１】本体の斜視図である。".
+            Dim 閉じ括弧 = InStr(図面文字(i), "】")
+            If 閉じ括弧 < 4 Then Continue For
+            Dim 図番 = Mid(図面文字(i), 3, 閉じ括弧 - 3)
+            If Not StrConv(図番, VbStrConv.Wide).StartsWith(StrConv(番号, VbStrConv.Wide), StringComparison.Ordinal) Then Continue For
+            ReDim Preserve 表示候補(表示候補.Length)
+            表示候補(UBound(表示候補)) = "図" & 図番 & "は、" & Mid(図面文字(i), 閉じ括弧 + 1)
+            示すようにを作成する(表示候補, i, 0)
+        Next
+        If 表示候補.Length = 0 Then Return False
+
+        Dim Ret = UseLargeForm(表示候補)
+        If Ret <> -1 Then 長い文書をセットする(図面番号, 表示候補(Ret))
+        Return True
+
+    End Function
 
     Private Sub 長い文書をセットする(ByVal 図面番号 As String, 表示文字 As String)
 
@@ -595,4 +682,20 @@ Module WordComplemention
         Return Ret
 
     End Function
+
+    ''' <summary>
+    ''' Puts the IME of the window that has the focus again into Mode, as the mode keys of a
+    ''' Japanese keyboard do (VK_DBE_ALPHANUMERIC, VK_DBE_KATAKANA, VK_DBE_HIRAGANA).
+    ''' </summary>
+    Friend Sub ChangeImeMode(ByVal Mode As ImeMode)
+        Dim vk As Byte
+        Select Case Mode
+            Case ImeMode.Hiragana : vk = &HF2
+            Case ImeMode.Katakana : vk = &HF1
+            Case ImeMode.Alpha : vk = &HF0
+            Case Else : Return
+        End Select
+        NativeMethods.keybd_event(vk, 0, 0, IntPtr.Zero)
+        NativeMethods.keybd_event(vk, 0, NativeMethods.KEYEVENTF_KEYUP, IntPtr.Zero)
+    End Sub
 End Module

@@ -224,6 +224,8 @@ Namespace Microsoft.Office.Tools.Ribbon
 
     Public Class RibbonButton
         Inherits RibbonControl
+        ''' <summary>The text shown under the label when the button is in a menu with large items.</summary>
+        Public Property Description As String
         Public Event Click As RibbonControlEventHandler
         ''' <summary>What a user's click does: raises Click.</summary>
         Public Overridable Sub PerformClick()

@@ -163,7 +163,10 @@ Namespace Microsoft.Office.Interop.Word
     Public Enum WdSaveFormat
         wdFormatDocument = 0
         wdFormatText = 2
+        wdFormatUnicodeText = 7
+        wdFormatHTML = 8
         wdFormatFilteredHTML = 10
+        wdFormatXMLDocument = 12
         wdFormatDocumentDefault = 16
     End Enum
 
@@ -235,6 +238,18 @@ Namespace Microsoft.Office.Interop.Word
 
     Public Enum WdHeaderFooterIndex
         wdHeaderFooterPrimary = 1
+        wdHeaderFooterFirstPage = 2
+        wdHeaderFooterEvenPages = 3
+    End Enum
+
+    Public Enum WdArrangeStyle
+        wdTiled = 0
+        wdIcons = 1
+    End Enum
+
+    Public Enum WdBreakType
+        wdLineBreak = 6
+        wdPageBreak = 7
     End Enum
 
 End Namespace

@@ -15,6 +15,8 @@ Public Module Host
     Private ReadOnly actions As New Queue(Of String)
     Private ReadOnly answers As New Queue(Of String)
     Private running As Integer
+    Private posted As Boolean
+    Private ctx As Form
     Private lastActivity As DateTime = DateTime.Now
     Private waitUntil As DateTime = DateTime.Now
     Private dialogSeen As New Dictionary(Of Form, DateTime)
@@ -35,7 +37,7 @@ Public Module Host
         Console.OutputEncoding = System.Text.Encoding.UTF8
         WinApp.SetUnhandledExceptionMode(UnhandledExceptionMode.CatchException)
         AddHandler WinApp.ThreadException, Sub(s, e) Report(e.Exception)
-        Dim ctx As New Form()
+        ctx = New Form()
         Dim h = ctx.Handle
         System.Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
         app = New Microsoft.Office.Interop.Word.Application()
@@ -67,6 +69,7 @@ Public Module Host
 
     ''' <summary>Runs the next action when the add-in's work has settled; answers dialogs.</summary>
     Private Sub Tick(sender As Object, e As EventArgs)
+        If posted Then Return
         Dim modal = WinApp.OpenForms.Cast(Of Form)().Where(Function(f) f.Visible AndAlso f.Modal).LastOrDefault()
         If modal IsNot Nothing Then
             If Not dialogSeen.ContainsKey(modal) Then
@@ -79,7 +82,7 @@ Public Module Host
             End If
             ' A pick list or other form of the add-in takes the next key or mouse action.
             If actions.Count > 0 AndAlso Not IsMessageBox(modal) AndAlso DateTime.Now > waitUntil Then
-                RunNext()
+                Post()
                 Return
             End If
             If (DateTime.Now - dialogSeen(modal)).TotalMilliseconds > DialogTimeout AndAlso DateTime.Now > waitUntil Then
@@ -93,10 +96,18 @@ Public Module Host
             Finish()
             Return
         End If
-        RunNext()
+        Post()
+    End Sub
+
+    ''' <summary>Runs the next action from the message loop, not inside the timer's Tick, so that
+    ''' the timer goes on ticking while an action waits in a modal form.</summary>
+    Private Sub Post()
+        posted = True
+        ctx.BeginInvoke(New MethodInvoker(AddressOf RunNext))
     End Sub
 
     Private Sub RunNext()
+        posted = False
         Dim a = actions.Dequeue()
         running += 1
         Try
@@ -123,11 +134,11 @@ Public Module Host
     ''' <summary>Closes a dialog with the named button (Yes, No, OK, Cancel); the default one when empty.</summary>
     Private Sub Answer(f As Form, name As String)
         Dim buttons = AllControls(f).OfType(Of Button)().ToList()
-        Dim b = buttons.FirstOrDefault(Function(x) String.Equals(x.DialogResult.ToString(), name, StringComparison.OrdinalIgnoreCase))
+        Dim b = buttons.FirstOrDefault(Function(x) String.Equals(x.DialogResult.ToString(), name, StringComparison.OrdinalIgnoreCase) OrElse
+                                           String.Equals(x.Text.Replace("&", ""), name, StringComparison.OrdinalIgnoreCase))
         If b Is Nothing AndAlso name = "" Then b = If(TryCast(f.AcceptButton, Button), buttons.FirstOrDefault())
-        Console.WriteLine("[dialog] answered " & If(b Is Nothing, "(closed)", b.DialogResult.ToString()))
+        Console.WriteLine("[dialog] answered " & If(b Is Nothing, "(closed)", b.Text.Replace("&", "")))
         If b IsNot Nothing Then
-            f.DialogResult = b.DialogResult
             b.PerformClick()
         Else
             f.Close()
