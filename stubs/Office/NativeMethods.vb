@@ -120,6 +120,13 @@ Public NotInheritable Class NativeMethods
         Return nxt.Proc(nCode, wParam, lParam)
     End Function
 
+    ''' <summary>Host side: how many hooks of the kind idHook are installed.</summary>
+    Public Shared Function HookCount(idHook As Integer) As Integer
+        SyncLock gate
+            Return hooks.Where(Function(h) h.Id = idHook).Count()
+        End SyncLock
+    End Function
+
     Private Shared Function FirstHook(id As Integer) As Hook
         SyncLock gate
             Return hooks.FirstOrDefault(Function(h) h.Id = id)

@@ -323,6 +323,7 @@ Public Module Host
                 Next
             Next
         End If
+        Console.WriteLine("== hooks == keyboard " & NativeMethods.HookCount(NativeMethods.WH_KEYBOARD) & ", mouse " & NativeMethods.HookCount(NativeMethods.WH_MOUSE))
         Console.WriteLine("== documents ==")
         For Each d As Document In app.Documents
             Console.WriteLine("-- " & d.FullName & If(d Is app.ActiveDocument, " (active)", ""))
