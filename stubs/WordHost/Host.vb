@@ -136,7 +136,8 @@ Public Module Host
         Dim buttons = AllControls(f).OfType(Of Button)().ToList()
         Dim b = buttons.FirstOrDefault(Function(x) String.Equals(x.DialogResult.ToString(), name, StringComparison.OrdinalIgnoreCase) OrElse
                                            String.Equals(x.Text.Replace("&", ""), name, StringComparison.OrdinalIgnoreCase))
-        If b Is Nothing AndAlso name = "" Then b = If(TryCast(f.AcceptButton, Button), buttons.FirstOrDefault())
+        ' A message box takes its default button; a form of the add-in without one is closed.
+        If b Is Nothing AndAlso name = "" Then b = If(TryCast(f.AcceptButton, Button), If(IsMessageBox(f), buttons.FirstOrDefault(), Nothing))
         Console.WriteLine("[dialog] answered " & If(b Is Nothing, "(closed)", b.Text.Replace("&", "")))
         If b IsNot Nothing Then
             b.PerformClick()
@@ -196,9 +197,37 @@ Public Module Host
                 p.WaitForExit()
             Case "print"
                 PrintState()
+            Case "form-click", "form-text"
+                FormControl(verb, arg)
+            Case "color"
+                ' The colour dialog's own form holds the dialog as its owner; the user picks the colour.
+                Dim f = WinApp.OpenForms.Cast(Of Form)().LastOrDefault(Function(x) x.Visible AndAlso x.Modal)
+                Dim cd = TryCast(f?.GetType().GetField("owner", BindingFlags.NonPublic Or BindingFlags.Instance)?.GetValue(f), ColorDialog)
+                If cd Is Nothing Then
+                    Console.WriteLine("[host] no colour dialog open for color=" & arg)
+                Else
+                    cd.Color = ColorTranslator.FromHtml("#" & arg)
+                End If
             Case Else
                 Console.WriteLine("[host] unknown action: " & action)
         End Select
+    End Sub
+
+    ''' <summary>Clicks a button (form-click=NAME) or enters text, or picks a list item by its text
+    ''' (form-text=NAME=TEXT), in the open dialog of the add-in; refused when hidden or disabled.</summary>
+    Private Sub FormControl(verb As String, arg As String)
+        Dim name = arg.Split("="c)(0)
+        Dim f = WinApp.OpenForms.Cast(Of Form)().LastOrDefault(Function(x) x.Visible AndAlso x.Modal)
+        Dim c = If(f Is Nothing, Nothing, AllControls(f).FirstOrDefault(Function(x) x.Name = name))
+        If c Is Nothing Then
+            Console.WriteLine("[host] no control " & name & " in an open dialog")
+        ElseIf Not (c.Visible AndAlso c.Enabled) Then
+            Console.WriteLine("[host] refused: " & name & " is " & If(c.Visible, "disabled", "hidden"))
+        ElseIf verb = "form-click" Then
+            DirectCast(c, IButtonControl).PerformClick()
+        Else
+            c.Text = arg.Substring(name.Length + 1)
+        End If
     End Sub
 
     Private Function PointAt(pos As Integer) As Point
