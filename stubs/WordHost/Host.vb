@@ -21,6 +21,7 @@ Public Module Host
     Private waitUntil As DateTime = DateTime.Now
     Private dialogSeen As New Dictionary(Of Form, DateTime)
     Private Const Settle As Integer = 300
+    Private imeText As String = ""
     Private Const DialogTimeout As Integer = 1500
 
     Private ReadOnly KeyCodes As New Dictionary(Of String, Integer)(StringComparer.OrdinalIgnoreCase) From {
@@ -164,9 +165,19 @@ Public Module Host
             Case "click"
                 ClickControl(arg)
             Case "type"
+                ' What has no key of its own goes through the IME, which commits each run of it
+                ' at once, as one VK_PROCESSKEY press.
+                Dim run = ""
                 For Each ch In arg
-                    TypeChar(ch)
+                    If OwnKey(ch) = 0 Then
+                        run &= ch
+                    Else
+                        ImeCommit(run)
+                        run = ""
+                        TypeChar(ch)
+                    End If
                 Next
+                ImeCommit(run)
             Case "key"
                 PressChord(arg)
             Case "select"
@@ -211,19 +222,27 @@ Public Module Host
         NativeMethods.SendMouse(NativeMethods.WM_LBUTTONUP, PointAt(e))
     End Sub
 
-    ''' <summary>A key press per character: its own virtual key where a key has one, VK_PROCESSKEY
-    ''' for what the IME commits.</summary>
+    ''' <summary>The virtual key of a character that has its own key; 0 for what the IME commits.</summary>
+    Private Function OwnKey(ch As Char) As Integer
+        If ch >= "a"c AndAlso ch <= "z"c Then Return AscW(Char.ToUpperInvariant(ch))
+        If (ch >= "A"c AndAlso ch <= "Z"c) OrElse (ch >= "0"c AndAlso ch <= "9"c) OrElse ch = " "c Then Return AscW(ch)
+        Return 0
+    End Function
+
+    ''' <summary>A key press for a character that has its own key.</summary>
     Private Sub TypeChar(ch As Char)
-        Dim vk As Integer
-        If ch >= "a"c AndAlso ch <= "z"c Then
-            vk = AscW(Char.ToUpperInvariant(ch))
-        ElseIf (ch >= "A"c AndAlso ch <= "Z"c) OrElse (ch >= "0"c AndAlso ch <= "9"c) OrElse ch = " "c Then
-            vk = AscW(ch)
-        Else
-            vk = &HE5
-        End If
-        NativeMethods.SendKey(vk, True, ch)
-        NativeMethods.SendKey(vk, False, ch)
+        NativeMethods.SendKey(OwnKey(ch), True, ch)
+        NativeMethods.SendKey(OwnKey(ch), False, ch)
+        WinApp.DoEvents()
+    End Sub
+
+    ''' <summary>The IME commits text: the key that commits it comes as VK_PROCESSKEY, and Word
+    ''' inserts the whole text.</summary>
+    Private Sub ImeCommit(text As String)
+        If text = "" Then Return
+        imeText = text
+        NativeMethods.SendKey(&HE5, True)
+        NativeMethods.SendKey(&HE5, False)
         WinApp.DoEvents()
     End Sub
 
@@ -272,6 +291,7 @@ Public Module Host
             Case &H23 : sel.EndKey(WdUnits.wdLine, ext) : app.RaiseSelectionChange()
             Case &H9 : sel.TypeText(vbTab)
             Case &H10, &H11, &H12, &H1B
+            Case &HE5 : sel.TypeText(imeText)
             Case Else
                 If ch <> Nothing Then sel.TypeText(ch.ToString())
         End Select
