@@ -343,6 +343,10 @@ Public Module Host
                 Next
             Next
         End If
+        ' The add-in's windows that show beside the document, with what their labels say.
+        For Each f In WinApp.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible AndAlso x IsNot ctx AndAlso Not x.Modal)
+            Console.WriteLine("form " & f.Name & ": " & DialogText(f))
+        Next
         Console.WriteLine("== documents ==")
         For Each d As Document In app.Documents
             Console.WriteLine("-- " & d.FullName & If(d Is app.ActiveDocument, " (active)", ""))
