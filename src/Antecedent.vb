@@ -1036,9 +1036,10 @@ spend:
     End Function
 
     ''' <summary>
-    ''' Finds each claim's header in NoRevDescription, after the previous claim, and turns its
-    ''' place into Word positions of Description through revmap: 開始 is the 【 of the header, 終了
-    ''' the end of the claim's text, before the breaks and spaces that follow it.
+    ''' Finds each claim's header in NoRevDescription, after the previous claim: 開始 is the place of
+    ''' the 【 of the header there (1-based), which 検索位置を読み替える counts from and maps through
+    ''' revmap; 終了 the Word position of the end of the claim's text, before the breaks and spaces
+    ''' that follow it.
     ''' </summary>
     Private Function 各請求項の開始と終了を取得する(クレーム() As クレーム) As クレーム()
 
@@ -1052,7 +1053,7 @@ spend:
             Do While 末尾 > 位置 AndAlso Mid(NoRevDescription, 末尾, 1) Like 正規クレーム末尾
                 末尾 -= 1
             Loop
-            クレーム(i).開始 = revmap(位置) - 1
+            クレーム(i).開始 = 位置
             クレーム(i).終了 = revmap(末尾)
             位置 = 末尾
         Next
