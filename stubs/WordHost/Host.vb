@@ -129,7 +129,9 @@ Public Module Host
     Private Function DialogText(f As Form) As String
         Dim fld = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
         If fld IsNot Nothing Then Return CStr(fld.GetValue(f))
-        Return String.Join(" ", f.Controls.Cast(Of Control)().Where(Function(c) TypeOf c Is Label).Select(Function(c) c.Text))
+        ' Labels say what they say; a list shows its items, the chosen one marked with *.
+        Return String.Join(" ", AllControls(f).Select(Function(c) If(TypeOf c Is Label, c.Text, If(TypeOf c Is ListBox,
+            String.Join(" | ", DirectCast(c, ListBox).Items.Cast(Of Object)().Select(Function(x, i) If(DirectCast(c, ListBox).GetSelected(i), "*", "") & x.ToString())), Nothing))).Where(Function(t) t IsNot Nothing))
     End Function
 
     ''' <summary>Closes a dialog with the named button (Yes, No, OK, Cancel); the default one when empty.</summary>
