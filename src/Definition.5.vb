@@ -177,11 +177,11 @@ Partial Module Definition
             If UBound(V) - 1 > 0 Then
                 For i = 0 To UBound(V) - 1
                     Nth2 = Nth2 + Len(V(i + 1)) + 1
-                    Dim CurrentCheck As String = Left(V(i), InStr(1, V(i), vbTab))
-                    Check = Left(V(i + 1), InStr(1, V(i + 1), vbTab))
-                    ' Only lines that contain a tab are compared, by the text up to and including
-                    ' their first tab.
-                    If String.Equals(CurrentCheck, Check, StringComparison.Ordinal) AndAlso V(i).Contains(vbTab) Then
+                    Dim CurrentCheck As String = Left(V(i), InStr(1, V(i), "･･･"))
+                    Check = Left(V(i + 1), InStr(1, V(i + 1), "･･･"))
+                    ' Only lines that contain "･･･" are compared, by the text up to and including
+                    ' its first "･".
+                    If String.Equals(CurrentCheck, Check, StringComparison.Ordinal) AndAlso V(i).Contains("･･･") Then
                         objDoc.Range(開始 + Nth1, 開始 + Nth2).Font.Color = WdColor.wdColorRed
                     End If
                     Nth1 = Nth1 + Len(V(i)) + 1
