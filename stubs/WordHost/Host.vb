@@ -163,6 +163,8 @@ Public Module Host
                 app.Documents.Open(IO.Path.GetFullPath(arg))
             Case "click"
                 ClickControl(arg)
+            Case "behind"
+                ClickControl(arg, True)
             Case "type"
                 For Each ch In arg
                     TypeChar(ch)
@@ -290,11 +292,13 @@ Public Module Host
         Next
     End Function
 
-    Private Sub ClickControl(name As String)
+    ''' <summary>Clicks a control. behind: raises its Click although the licence layout hides it, as
+    ''' a test that begins behind the licence check does; the layout is left as it is.</summary>
+    Private Sub ClickControl(name As String, Optional behind As Boolean = False)
         Dim found = AllRibbonControls().FirstOrDefault(Function(x) x.ctl.Name = name)
         If found.ctl Is Nothing Then
             Console.WriteLine("[host] no ribbon control " & name)
-        ElseIf Not (found.tab.Visible AndAlso found.group.Visible AndAlso found.ctl.Visible) Then
+        ElseIf Not behind AndAlso Not (found.tab.Visible AndAlso found.group.Visible AndAlso found.ctl.Visible) Then
             Console.WriteLine("[host] refused: " & name & " is hidden")
         ElseIf Not found.ctl.Enabled Then
             Console.WriteLine("[host] refused: " & name & " is disabled")
