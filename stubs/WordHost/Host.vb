@@ -35,6 +35,8 @@ Public Module Host
             Return 2
         End If
         Console.OutputEncoding = System.Text.Encoding.UTF8
+        ' A Windows profile always has a desktop folder; the add-in writes files there.
+        IO.Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory))
         WinApp.SetUnhandledExceptionMode(UnhandledExceptionMode.CatchException)
         AddHandler WinApp.ThreadException, Sub(s, e) Report(e.Exception)
         ctx = New Form()
