@@ -185,6 +185,8 @@ Public Module Host
                 NativeMethods.SendMouse(NativeMethods.WM_LBUTTONUP, PointAt(CInt(arg)))
             Case "track"
                 app.ActiveDocument.TrackRevisions = (arg = "on")
+            Case "comment"
+                app.ActiveDocument.Comments.Add(app.Selection.Range, arg)
             Case "save"
                 app.ActiveDocument.Save()
             Case "saveas"
