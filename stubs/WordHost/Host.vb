@@ -82,6 +82,11 @@ Public Module Host
                 Answer(modal, actions.Dequeue().Substring(7))
                 Return
             End If
+            If actions.Count > 0 AndAlso actions.Peek().StartsWith("files=") AndAlso Not IsMessageBox(modal) Then
+                ' Mono's file dialog first makes its thumbnails; pressing Open before then hangs it.
+                If (DateTime.Now - dialogSeen(modal)).TotalMilliseconds > 1000 Then PickFiles(modal, actions.Dequeue().Substring(6))
+                Return
+            End If
             ' A pick list or other form of the add-in takes the next key or mouse action.
             If actions.Count > 0 AndAlso Not IsMessageBox(modal) AndAlso DateTime.Now > waitUntil Then
                 Post()
@@ -148,6 +153,21 @@ Public Module Host
         lastActivity = DateTime.Now
     End Sub
 
+    ''' <summary>Answers a file dialog as a user does: types the files, quoted, into its file name
+    ''' box and presses Open (Mono's dialog is a form whose owner is the FileDialog).</summary>
+    Private Sub PickFiles(f As Form, paths As String)
+        Dim owner = f.GetType().GetField("owner", BindingFlags.NonPublic Or BindingFlags.Instance)?.GetValue(f)
+        If Not TypeOf owner Is FileDialog Then
+            Console.WriteLine("[dialog] not a file dialog for files=" & paths)
+            Return
+        End If
+        Dim field = Function(n As String) GetType(FileDialog).GetField(n, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(owner)
+        DirectCast(field("fileNameComboBox"), ComboBox).Text = String.Join(" ", paths.Split(";"c).Select(Function(p) """" & IO.Path.GetFullPath(p) & """"))
+        Console.WriteLine("[dialog] files " & paths)
+        DirectCast(field("openSaveButton"), Button).PerformClick()
+        lastActivity = DateTime.Now
+    End Sub
+
     Private Function AllControls(c As Control) As IEnumerable(Of Control)
         Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(AllControls(x)))
     End Function
@@ -197,6 +217,8 @@ Public Module Host
                 waitUntil = DateTime.Now.AddMilliseconds(CInt(arg))
             Case "answer"
                 Console.WriteLine("[dialog] none open for answer=" & arg)
+            Case "files"
+                Console.WriteLine("[dialog] no file dialog open for files=" & arg)
             Case "shot"
                 Dim p = Process.Start("import", "-window root """ & IO.Path.GetFullPath(arg) & """")
                 p.WaitForExit()
