@@ -36,6 +36,8 @@ Public Module Host
             Return 2
         End If
         Console.OutputEncoding = System.Text.Encoding.UTF8
+        ' A Windows profile always has a desktop folder; the add-in writes files there.
+        IO.Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory))
         WinApp.SetUnhandledExceptionMode(UnhandledExceptionMode.CatchException)
         AddHandler WinApp.ThreadException, Sub(s, e) Report(e.Exception)
         ctx = New Form()
@@ -79,6 +81,11 @@ Public Module Host
             End If
             If actions.Count > 0 AndAlso actions.Peek().StartsWith("answer=") Then
                 Answer(modal, actions.Dequeue().Substring(7))
+                Return
+            End If
+            If actions.Count > 0 AndAlso actions.Peek().StartsWith("files=") AndAlso Not IsMessageBox(modal) Then
+                ' Mono's file dialog first makes its thumbnails; pressing Open before then hangs it.
+                If (DateTime.Now - dialogSeen(modal)).TotalMilliseconds > 1000 Then PickFiles(modal, actions.Dequeue().Substring(6))
                 Return
             End If
             ' A pick list or other form of the add-in takes the next key or mouse action.
@@ -150,6 +157,21 @@ Public Module Host
         lastActivity = DateTime.Now
     End Sub
 
+    ''' <summary>Answers a file dialog as a user does: types the files, quoted, into its file name
+    ''' box and presses Open (Mono's dialog is a form whose owner is the FileDialog).</summary>
+    Private Sub PickFiles(f As Form, paths As String)
+        Dim owner = f.GetType().GetField("owner", BindingFlags.NonPublic Or BindingFlags.Instance)?.GetValue(f)
+        If Not TypeOf owner Is FileDialog Then
+            Console.WriteLine("[dialog] not a file dialog for files=" & paths)
+            Return
+        End If
+        Dim field = Function(n As String) GetType(FileDialog).GetField(n, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(owner)
+        DirectCast(field("fileNameComboBox"), ComboBox).Text = String.Join(" ", paths.Split(";"c).Select(Function(p) """" & IO.Path.GetFullPath(p) & """"))
+        Console.WriteLine("[dialog] files " & paths)
+        DirectCast(field("openSaveButton"), Button).PerformClick()
+        lastActivity = DateTime.Now
+    End Sub
+
     Private Function AllControls(c As Control) As IEnumerable(Of Control)
         Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(AllControls(x)))
     End Function
@@ -167,6 +189,8 @@ Public Module Host
                 app.Documents.Open(IO.Path.GetFullPath(arg))
             Case "click"
                 ClickControl(arg)
+            Case "behind"
+                ClickControl(arg, True)
             Case "type"
                 ' What has no key of its own goes through the IME, which commits each run of it
                 ' at once, as one VK_PROCESSKEY press.
@@ -195,6 +219,8 @@ Public Module Host
                 NativeMethods.SendMouse(NativeMethods.WM_LBUTTONUP, PointAt(CInt(arg)))
             Case "track"
                 app.ActiveDocument.TrackRevisions = (arg = "on")
+            Case "comment"
+                app.ActiveDocument.Comments.Add(app.Selection.Range, arg)
             Case "save"
                 app.ActiveDocument.Save()
             Case "saveas"
@@ -205,6 +231,8 @@ Public Module Host
                 waitUntil = DateTime.Now.AddMilliseconds(CInt(arg))
             Case "answer"
                 Console.WriteLine("[dialog] none open for answer=" & arg)
+            Case "files"
+                Console.WriteLine("[dialog] no file dialog open for files=" & arg)
             Case "shot"
                 Dim p = Process.Start("import", "-window root """ & IO.Path.GetFullPath(arg) & """")
                 p.WaitForExit()
@@ -341,11 +369,13 @@ Public Module Host
         Next
     End Function
 
-    Private Sub ClickControl(name As String)
+    ''' <summary>Clicks a control. behind: raises its Click although the licence layout hides it, as
+    ''' a test that begins behind the licence check does; the layout is left as it is.</summary>
+    Private Sub ClickControl(name As String, Optional behind As Boolean = False)
         Dim found = AllRibbonControls().FirstOrDefault(Function(x) x.ctl.Name = name)
         If found.ctl Is Nothing Then
             Console.WriteLine("[host] no ribbon control " & name)
-        ElseIf Not (found.tab.Visible AndAlso found.group.Visible AndAlso found.ctl.Visible) Then
+        ElseIf Not behind AndAlso Not (found.tab.Visible AndAlso found.group.Visible AndAlso found.ctl.Visible) Then
             Console.WriteLine("[host] refused: " & name & " is hidden")
         ElseIf Not found.ctl.Enabled Then
             Console.WriteLine("[host] refused: " & name & " is disabled")
