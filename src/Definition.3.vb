@@ -218,7 +218,7 @@ Partial Module Definition
         ' Only a run of one to five leading digits becomes the integer part. Anything else is
         ' scaled by 10^15, so it sorts after every numeral up to 99999.
         If String.IsNullOrEmpty(sg) = False And Len(sg) < 6 Then
-            rtn = CDbl(StrConv(sg, vbNarrow))
+            rtn = CDbl(sg)
             ' j already points at the first non-digit, so each later character adds its narrow
             ' code times 0.01^j. For example, "12a" gives 12 + 97 × 0.01^3 = 12.000097.
             For j = j To Len(i)

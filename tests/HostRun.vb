@@ -21,7 +21,8 @@ Public Class HostRun
 
     ''' <summary>Starts the host on DOCUMENT with the actions and returns what it printed.</summary>
     Public Function Run(document As String, ParamArray actions As String()) As String
-        Dim exe = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "WordHost.exe")
+        ' Actions that begin behind the licence check run in the tests' own start (BehindTheCheck).
+        Dim exe = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, If(actions.Any(Function(a) a.StartsWith("behind=")), "Tests.exe", "WordHost.exe"))
         Dim psi As New ProcessStartInfo("mono", """" & exe & """ " & String.Join(" ", {document}.Concat(actions).Select(Function(a) """" & a & """")))
         psi.UseShellExecute = False
         psi.RedirectStandardOutput = True

@@ -1,7 +1,7 @@
 ' Jobs 9, 10 and 13-29: the ribbon commands, clicked through the host on specification documents.
 ' Controls of the PRO layout are clicked in a second start with the same HOME (the first start
 ' turns assist on); controls that only the admin layout shows begin behind the licence check
-' (behind=NAME raises their Click).
+' (behind=NAME, in the tests' own start BehindTheCheck, raises their Click).
 Imports System.IO
 Imports System.Text
 
@@ -92,22 +92,27 @@ Public Class RibbonTests
 
     ' ---- D. ribbon commands ----
 
+    ''' <summary>Signs in half-width digits: Mono's VB runtime does not convert full-width ones in CDbl.</summary>
+    Private Shared Function HalfWidthDigits(text As String) As String
+        Return String.Concat(text.Select(Function(c) If(c >= "０"c AndAlso c <= "９"c, ChrW(AscW(c) - &HFEE0), c)))
+    End Function
+
     <Fact>
     Public Sub SignTableInEachLayout()
         Dim h As New HostRun()
-        Dim d = Pro(h, "s.doc", Spec.Replace("本体１０は、フレーム１１を有する。", "本体１０、１２は、フレーム１１を有する。本体１０、１２は、蓋１２を有する。蓋１２は開く。"))
-        ' 縦分解型 (the default): one sign a line, the two lines sharing sign １２ marked red.
+        Dim d = Pro(h, "s.doc", HalfWidthDigits(Spec).Replace("本体10は、フレーム11を有する。", "本体10、12は、フレーム11を有する。本体10、12は、蓋12を有する。蓋12は開く。"))
+        ' 縦分解型 (the default): one sign a line, the two lines sharing sign 12 marked red.
         Dim out = h.Run(d, "click-at=0", "click=符号一覧ボタン")
-        Assert.StartsWith("  【符号の説明】" & vbLf & "  １･･･搬送装置" & vbLf & "  １０･･･本体" & vbLf & "  １１･･･フレーム" & vbLf & "  １２･･･本体" & vbLf & "  １２･･･蓋" & vbLf & "  ２０･･･駆動モータ" & vbLf & "  ３０･･･ベルト", Text(out))
-        Assert.Contains("  １２･･･本体" & vbLf & "    [35-43) color=wdColorRed", out.Replace(vbCr, ""))
-        Assert.Contains("  １２･･･蓋" & vbLf & "    [43-50) color=wdColorRed", out.Replace(vbCr, ""))
+        Assert.StartsWith("  【符号の説明】" & vbLf & "  1･･･搬送装置" & vbLf & "  10･･･本体" & vbLf & "  11･･･フレーム" & vbLf & "  12･･･本体" & vbLf & "  12･･･蓋" & vbLf & "  20･･･駆動モータ" & vbLf & "  30･･･ベルト", Text(out))
+        Assert.Contains("  12･･･本体" & vbLf & "    [35-43) color=wdColorRed", out.Replace(vbCr, ""))
+        Assert.Contains("  12･･･蓋" & vbLf & "    [43-50) color=wdColorRed", out.Replace(vbCr, ""))
         out = h.Run(d, "click=縦型ボタン", "click-at=0", "click=符号一覧ボタン")
-        Assert.StartsWith("  【符号の説明】" & vbLf & "  １･･･搬送装置" & vbLf & "  １０、１２･･･本体" & vbLf & "  １１･･･フレーム" & vbLf & "  １２･･･蓋", Text(out))
+        Assert.StartsWith("  【符号の説明】" & vbLf & "  1･･･搬送装置" & vbLf & "  10、12･･･本体" & vbLf & "  11･･･フレーム" & vbLf & "  12･･･蓋", Text(out))
         Assert.Contains("縦分解型ボタン [ ] ""縦分解型""" & vbLf & "    縦型ボタン [x]", out.Replace(vbCr, ""))
         out = h.Run(d, "click=横型ボタン", "click-at=0", "click=符号一覧ボタン")
-        Assert.StartsWith("  【符号の説明】" & vbLf & "  １･･･搬送装置、１０、１２･･･本体、１１･･･フレーム、１２･･･蓋、２０･･･駆動モータ、３０･･･ベルト" & vbLf & "  " & vbLf, Text(out))
+        Assert.StartsWith("  【符号の説明】" & vbLf & "  1･･･搬送装置、10、12･･･本体、11･･･フレーム、12･･･蓋、20･･･駆動モータ、30･･･ベルト" & vbLf & "  " & vbLf, Text(out))
         out = h.Run(d, "click=符号のみボタン", "click-at=0", "click=符号一覧ボタン")
-        Assert.StartsWith("  【符号の説明】" & vbLf & "  １" & vbLf & "  １０" & vbLf & "  １１" & vbLf & "  １２" & vbLf & "  １２" & vbLf & "  ２０" & vbLf & "  ３０" & vbLf & "  【発明の名称】", Text(out))
+        Assert.StartsWith("  【符号の説明】" & vbLf & "  1" & vbLf & "  10" & vbLf & "  11" & vbLf & "  12" & vbLf & "  12" & vbLf & "  20" & vbLf & "  30" & vbLf & "  【発明の名称】", Text(out))
     End Sub
 
     <Fact>

@@ -13,6 +13,8 @@ Public Module Host
     Private app As Microsoft.Office.Interop.Word.Application
     Private runtime As Microsoft.Office.Tools.AddInRuntime
     Private ReadOnly actions As New Queue(Of String)
+    ''' <summary>Actions that a program running the host in its own process adds (the tests).</summary>
+    Public ReadOnly ExtraActions As New Dictionary(Of String, Action(Of String))
     Private ReadOnly answers As New Queue(Of String)
     Private running As Integer
     Private posted As Boolean
@@ -189,8 +191,6 @@ Public Module Host
                 app.Documents.Open(IO.Path.GetFullPath(arg))
             Case "click"
                 ClickControl(arg)
-            Case "behind"
-                ClickControl(arg, True)
             Case "type"
                 ' What has no key of its own goes through the IME, which commits each run of it
                 ' at once, as one VK_PROCESSKEY press.
@@ -250,7 +250,11 @@ Public Module Host
                     cd.Color = ColorTranslator.FromHtml("#" & arg)
                 End If
             Case Else
-                Console.WriteLine("[host] unknown action: " & action)
+                If ExtraActions.ContainsKey(verb) Then
+                    ExtraActions(verb)(arg)
+                Else
+                    Console.WriteLine("[host] unknown action: " & action)
+                End If
         End Select
     End Sub
 
@@ -356,7 +360,7 @@ Public Module Host
         End Select
     End Sub
 
-    Private Iterator Function AllRibbonControls() As IEnumerable(Of (tab As RibbonTab, group As RibbonGroup, ctl As RibbonControl))
+    Public Iterator Function AllRibbonControls() As IEnumerable(Of (tab As RibbonTab, group As RibbonGroup, ctl As RibbonControl))
         If runtime Is Nothing Then Return
         For Each r In runtime.Ribbons
             For Each t In r.Tabs
@@ -369,13 +373,11 @@ Public Module Host
         Next
     End Function
 
-    ''' <summary>Clicks a control. behind: raises its Click although the licence layout hides it, as
-    ''' a test that begins behind the licence check does; the layout is left as it is.</summary>
-    Private Sub ClickControl(name As String, Optional behind As Boolean = False)
+    Private Sub ClickControl(name As String)
         Dim found = AllRibbonControls().FirstOrDefault(Function(x) x.ctl.Name = name)
         If found.ctl Is Nothing Then
             Console.WriteLine("[host] no ribbon control " & name)
-        ElseIf Not behind AndAlso Not (found.tab.Visible AndAlso found.group.Visible AndAlso found.ctl.Visible) Then
+        ElseIf Not (found.tab.Visible AndAlso found.group.Visible AndAlso found.ctl.Visible) Then
             Console.WriteLine("[host] refused: " & name & " is hidden")
         ElseIf Not found.ctl.Enabled Then
             Console.WriteLine("[host] refused: " & name & " is disabled")
