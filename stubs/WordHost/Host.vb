@@ -37,7 +37,7 @@ Public Module Host
             Console.WriteLine("usage: WordHost.exe DOCUMENT [ACTION]...")
             Return 2
         End If
-        Console.OutputEncoding = System.Text.Encoding.UTF8
+        Console.OutputEncoding = New System.Text.UTF8Encoding(False)
         ' A Windows profile always has a desktop folder; the add-in writes files there.
         IO.Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory))
         WinApp.SetUnhandledExceptionMode(UnhandledExceptionMode.CatchException)
@@ -178,8 +178,11 @@ Public Module Host
         Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(AllControls(x)))
     End Function
 
+    ''' <summary>The Word window has the focus, with the caret drawn at the selection.</summary>
     Private Sub FocusWord()
-        If app.Documents.Count > 0 Then NativeMethods.FocusWindow = New IntPtr(app.ActiveWindow.Hwnd)
+        If app.Documents.Count = 0 Then Return
+        NativeMethods.FocusWindow = New IntPtr(app.ActiveWindow.Hwnd)
+        NativeMethods.SetCaret(PointAt(app.Selection.Start))
     End Sub
 
     Private Sub Perform(action As String)
