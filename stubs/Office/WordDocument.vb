@@ -753,7 +753,9 @@ Namespace Microsoft.Office.Interop.Word
         End Function
     End Class
 
-    Public Class Tables
+    ''' <summary>The tables, pictures or drawings of a document: the model keeps only how many the
+    ''' file held.</summary>
+    Public MustInherit Class CountedObjects
         Private ReadOnly n As Integer
 
         Friend Sub New(n As Integer)
@@ -765,34 +767,27 @@ Namespace Microsoft.Office.Interop.Word
                 Return n
             End Get
         End Property
+    End Class
+
+    Public Class Tables
+        Inherits CountedObjects
+        Friend Sub New(n As Integer)
+            MyBase.New(n)
+        End Sub
     End Class
 
     Public Class InlineShapes
-        Private ReadOnly n As Integer
-
+        Inherits CountedObjects
         Friend Sub New(n As Integer)
-            Me.n = n
+            MyBase.New(n)
         End Sub
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return n
-            End Get
-        End Property
     End Class
 
     Public Class Shapes
-        Private ReadOnly n As Integer
-
+        Inherits CountedObjects
         Friend Sub New(n As Integer)
-            Me.n = n
+            MyBase.New(n)
         End Sub
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return n
-            End Get
-        End Property
     End Class
 
     Public Class LineNumbering
