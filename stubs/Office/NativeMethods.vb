@@ -13,7 +13,6 @@ Public NotInheritable Class NativeMethods
     Public Const WH_MOUSE As Integer = 7
     Public Const HC_ACTION As Integer = 0
     Public Const KEYEVENTF_KEYUP As Integer = 2
-    Public Const WM_MOUSEMOVE As Integer = &H200
     Public Const WM_LBUTTONDOWN As Integer = &H201
     Public Const WM_LBUTTONUP As Integer = &H202
     Public Const WM_LBUTTONDBLCLK As Integer = &H203
@@ -78,16 +77,8 @@ Public NotInheritable Class NativeMethods
         End SyncLock
     End Function
 
-    Public Shared Function GetAsyncKeyState(vKey As Integer) As Short
-        Return GetKeyState(vKey)
-    End Function
-
     Public Shared Function GetCurrentThreadId() As Integer
         Return 1
-    End Function
-
-    Public Shared Function GetModuleHandle(lpModuleName As String) As IntPtr
-        Return New IntPtr(&H400000)
     End Function
 
     Public Shared Function SetWindowsHookEx(idHook As Integer, lpfn As HookProc, hMod As IntPtr, dwThreadId As Integer) As IntPtr

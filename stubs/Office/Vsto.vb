@@ -38,7 +38,9 @@ Namespace Microsoft.Office.Tools
         End Function
     End Class
 
-    Public Class CustomTaskPaneCollection
+    ''' <summary>The add-in's task pane and smart tag collections: the add-in holds none, so there
+    ''' is nothing to initialise or release.</summary>
+    Public MustInherit Class HostCollection
         Implements IDisposable, ISupportInitialize
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
         End Sub
@@ -48,14 +50,12 @@ Namespace Microsoft.Office.Tools
         End Sub
     End Class
 
+    Public Class CustomTaskPaneCollection
+        Inherits HostCollection
+    End Class
+
     Public Class SmartTagCollection
-        Implements IDisposable, ISupportInitialize
-        Public Sub BeginInit() Implements ISupportInitialize.BeginInit
-        End Sub
-        Public Sub EndInit() Implements ISupportInitialize.EndInit
-        End Sub
-        Public Sub Dispose() Implements IDisposable.Dispose
-        End Sub
+        Inherits HostCollection
     End Class
 
     ''' <summary>The base of an add-in's ThisAddIn: the lifecycle that VSTO runs.</summary>

@@ -534,10 +534,6 @@ Namespace Microsoft.Office.Interop.Word
 
         Public Property Type As WdViewType = WdViewType.wdPrintView
         Public Property DisplayBackgrounds As Boolean
-        Public Property ShowRevisionsAndComments As Boolean = True
-        Public Property RevisionsView As Integer
-        Public Property MarkupMode As Integer
-        Public Property ShowAll As Boolean
         Public Property SplitSpecial As WdSpecialPane = WdSpecialPane.wdPaneNone
 
         ''' <summary>Moves the selection into the header or footer of the current page, or back

@@ -832,11 +832,9 @@ Namespace Microsoft.Office.Interop.Word
     Public Class FillFormat
         Public Property Visible As Microsoft.Office.Core.MsoTriState = Microsoft.Office.Core.MsoTriState.msoFalse
         Public ReadOnly Property ForeColor As New ColorFormat()
-        Public Property Solid_ As Boolean
 
         ''' <summary>Makes the fill a uniform colour.</summary>
         Public Sub Solid()
-            Solid_ = True
             Visible = Microsoft.Office.Core.MsoTriState.msoTrue
         End Sub
     End Class

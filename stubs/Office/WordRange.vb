@@ -76,12 +76,6 @@ Namespace Microsoft.Office.Interop.Word
             End Get
         End Property
 
-        Public ReadOnly Property StoryType As WdStoryType
-            Get
-                Return story.Type
-            End Get
-        End Property
-
         ''' <summary>The text of the span; deleted revisions are left out while the document's
         ''' ShowRevisions is False. Setting it replaces the span (tracked when Track Changes is on)
         ''' and the range then covers the new text.</summary>
@@ -111,17 +105,6 @@ Namespace Microsoft.Office.Interop.Word
                                story.InsertText(at, Text, f)
                                s = Math.Min(a, at)
                                e = at + Text.Length
-                           End Sub)
-        End Sub
-
-        Public Sub InsertBefore(Text As String)
-            If String.IsNullOrEmpty(Text) Then Return
-            story.Doc.Edit(Sub()
-                               Dim b = e
-                               Dim at = s
-                               story.InsertText(at, Text, story.BaseFmt(at, at))
-                               s = at
-                               e = b + Text.Length
                            End Sub)
         End Sub
 

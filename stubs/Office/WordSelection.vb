@@ -227,11 +227,6 @@ Namespace Microsoft.Office.Interop.Word
             pending = Nothing
         End Sub
 
-        Public Sub InsertBefore(Text As String)
-            rng.InsertBefore(Text)
-            pending = Nothing
-        End Sub
-
         ''' <summary>Replaces the selection by a break (page break by default); the caret goes after it.</summary>
         Public Sub InsertBreak(Optional Type As Object = Nothing)
             Dim t As Integer = If(Document.IsGiven(Type), CInt(Type), WdBreakType.wdPageBreak)

@@ -15,7 +15,6 @@ Public Module Host
     Private ReadOnly actions As New Queue(Of String)
     ''' <summary>Actions that a program running the host in its own process adds (the tests).</summary>
     Public ReadOnly ExtraActions As New Dictionary(Of String, Action(Of String))
-    Private ReadOnly answers As New Queue(Of String)
     Private running As Integer
     Private posted As Boolean
     Private ctx As Form
