@@ -17,10 +17,11 @@ Partial Module Assist
             With objFind
                 .Text = "[０-９ａ-ｚＡ-Ｚ／－．]{1,}"
                 .MatchWildcards = True
-                Do While .Execute()
+                Do While .Execute() AndAlso findRng.End <= wrkRng.End
                     findRng.CharacterWidth = Word.WdCharacterWidth.wdWidthHalfWidth
                     ' Collapsing to the end makes the next Execute search on from the previous
-                    ' match instead of finding it again.
+                    ' match instead of finding it again; it searches on past objrng, so the loop
+                    ' ends at a match beyond it.
                     findRng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
                 Loop
                 ' Word keeps Find settings between uses, so wildcard mode and the text are reset

@@ -101,12 +101,12 @@ Partial Friend Module Definition
                     r.Font.Underline = indexWdUnderline_wdUnderlineSingle
                     r.Revisions.AcceptAll()
                 Case tindexWdRevisionType_wdRevisionDelete
-                    ' If the character before the deletion in objDoc is not underlined and no
+                    ' If the character before the deletion in the copy is not underlined and no
                     ' revision follows, the range is widened by one character on each side. After
                     ' the deleted text is accepted away, the neighbouring characters are left
                     ' underlined to mark where the deletion was.
-                    If objDoc.Range(r.Start - 1, r.Start).Font.Underline = indexWdUnderline_wdUnderlineNone _
-                            And objDoc.Range(r.End, r.End + 1).Revisions.Count = 0 Then
+                    If tempdoc.Range(r.Start - 1, r.Start).Font.Underline = indexWdUnderline_wdUnderlineNone _
+                            And tempdoc.Range(r.End, r.End + 1).Revisions.Count = 0 Then
                         r.MoveStart(WdUnits.wdCharacter, -1)
                         r.MoveEnd(WdUnits.wdCharacter, 1)
                     End If

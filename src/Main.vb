@@ -768,7 +768,7 @@ Friend Class Main
 
     ''' <summary>
     ''' Copies this toggle's state into アシストボタン1 first, because the shared handler reads
-    ''' アシストボタン1.Checked.
+    ''' アシストボタン1.Checked, and takes its state back after, as a refusal unticks アシストボタン1.
     ''' </summary>
     Private Sub アシストボタン2_Click() Handles アシストボタン2.Click
         If アシストボタン2.Checked = True Then
@@ -777,6 +777,7 @@ Friend Class Main
             アシストボタン1.Checked = False
         End If
         アシストボタン1_Click()
+        アシストボタン2.Checked = アシストボタン1.Checked
     End Sub
 
     Private Sub Mainによる初期設定をする()

@@ -70,6 +70,15 @@ Public Class RibbonTests
     End Sub
 
     <Fact>
+    Public Sub AutoHalfWidthConvertsTheSelectionOnly()
+        Dim h As New HostRun()
+        ' ＡＢＣ１２ (116-121) is selected; the full-width signs before and after it stay.
+        Dim d = Write(h, "w.doc", Spec.Replace("フレーム１１を", "フレーム１１とＡＢＣ１２を"))
+        Dim out = h.Run(d, "click=アシストボタン2", "select=116-121", "click=自動半角ボタン")
+        Assert.Contains("搬送装置１は、本体１０と、駆動モータ２０と、ベルト３０とを備える。本体１０は、フレーム１１とABC12を有する。駆動モータ２０は", Text(out))
+    End Sub
+
+    <Fact>
     Public Sub OneTimeConversionBehindTheCheck()
         Dim h As New HostRun()
         Dim d = Write(h, "w.doc", Spec.Replace("フレーム１１を", "フレーム１１とabc12を"))
@@ -92,7 +101,7 @@ Public Class RibbonTests
 
     ' ---- D. ribbon commands ----
 
-    ''' <summary>Signs in half-width digits: Mono's VB runtime does not convert full-width ones in CDbl.</summary>
+    ''' <summary>Signs in half-width digits.</summary>
     Private Shared Function HalfWidthDigits(text As String) As String
         Return String.Concat(text.Select(Function(c) If(c >= "０"c AndAlso c <= "９"c, ChrW(AscW(c) - &HFEE0), c)))
     End Function
@@ -113,6 +122,16 @@ Public Class RibbonTests
         Assert.StartsWith("  【符号の説明】" & vbLf & "  1･･･搬送装置、10、12･･･本体、11･･･フレーム、12･･･蓋、20･･･駆動モータ、30･･･ベルト" & vbLf & "  " & vbLf, Text(out))
         out = h.Run(d, "click=符号のみボタン", "click-at=0", "click=符号一覧ボタン")
         Assert.StartsWith("  【符号の説明】" & vbLf & "  1" & vbLf & "  10" & vbLf & "  11" & vbLf & "  12" & vbLf & "  12" & vbLf & "  20" & vbLf & "  30" & vbLf & "  【発明の名称】", Text(out))
+    End Sub
+
+    <Fact>
+    Public Sub SignTableWithFullWidthSigns()
+        Dim h As New HostRun()
+        Dim d = Pro(h, "f.doc", Spec.Replace("本体１０は、フレーム１１を有する。", "本体１０、１２は、フレーム１１を有する。蓋１２は開く。"))
+        Dim out = h.Run(d, "click-at=0", "click=符号一覧ボタン").Replace(vbCr, "")
+        Assert.StartsWith("  【符号の説明】" & vbLf & "  １･･･搬送装置" & vbLf & "  １０･･･本体" & vbLf & "  １１･･･フレーム" & vbLf & "  １２･･･本体", Text(out))
+        Assert.Contains("  １２･･･本体" & vbLf & "    [35-43) color=wdColorRed", out)
+        Assert.Contains("  １２･･･蓋" & vbLf & "    [43-50) color=wdColorRed", out)
     End Sub
 
     <Fact>
@@ -225,15 +244,17 @@ Public Class RibbonTests
     Public Sub AcceptAllAndUnderlineFromRevisions()
         Dim h As New HostRun()
         Dim d = Write(h, "r.doc", Spec)
-        ' 、物 (30-32) deleted and 新 typed under track changes, a comment on 40-42.
+        ' 、物 (30-32) deleted and 新 typed under track changes, a comment on 40-42; then 本体１０と、 deleted after 新.
         Dim out = h.Run(d, "click=アシストボタン2", "track=on", "select=30-32", "key=Delete", "select=40-42", "comment=要確認", "behind=全文承諾ボタン")
         Assert.Contains("  本発明は品を搬送する", Text(out))
         Assert.DoesNotContain("size=12 del", out)
         Assert.DoesNotContain("comment [", out)
-        out = New HostRun().Run(d, "click=アシストボタン2", "track=on", "select=30-32", "key=Delete", "click-at=60", "type=新", "behind=変更履歴から下線ボタン").Replace(vbCr, "")
+        out = New HostRun().Run(d, "click=アシストボタン2", "track=on", "select=30-32", "key=Delete", "click-at=60", "type=新", "select=78-84", "key=Delete", "behind=変更履歴から下線ボタン").Replace(vbCr, "")
         Dim copy = out.Substring(out.IndexOf("-- 文書1"))
         Assert.Contains("  本発明は品を搬送する搬送装置に関する。" & vbLf & "    [26-29) size=12" & vbLf & "    [29-31) underline=wdUnderlineSingle", copy)
         Assert.Contains("  【発明を実施するための形新態】" & vbLf & "    [46-58) size=12" & vbLf & "    [58-59) underline=wdUnderlineSingle", copy)
+        Assert.Contains("  搬送装置１は、駆動モータ２０と、ベルト３０とを備える。", copy)
+        Assert.Contains("    [75-76) underline=wdUnderlineSingle size=12" & vbLf & "    [76-77) color=wdColorRose underline=wdUnderlineSingle", copy)
         Assert.Contains("    [30-32) size=12 del", out.Substring(0, out.IndexOf("-- 文書1")))
     End Sub
 

@@ -44,10 +44,33 @@ Public Class StartTests
     End Sub
 
     <Fact>
+    Public Sub DocumentOpenedLaterStartsWithAssistOn()
+        Dim h As New HostRun()
+        Dim spec = h.Doc("spec.doc")
+        h.Run(spec, "click=アシストボタン2")
+        Dim out = h.Run(h.Doc("plain.doc"), "open=" & spec)
+        Assert.Contains("アシストボタン2 [x]", out)
+        Assert.Contains("== hooks == keyboard 1, mouse 1", out)
+        Assert.Contains("spec.doc (active)", out)
+        Assert.Contains("color=wdColorPaleBlue", out)
+    End Sub
+
+    <Fact>
+    Public Sub QuitWithTwoDocumentsReleasesTheHooks()
+        Dim h As New HostRun()
+        Dim spec = h.Doc("spec.doc")
+        h.Run(spec, "click=アシストボタン2")
+        Dim out = h.Run(spec, "open=" & h.Doc("plain.doc"))
+        Assert.Contains("== hooks == keyboard 1, mouse 1", out)
+        Assert.Contains("Word quit 1 time(s), hooks left: keyboard 0, mouse 0", out)
+    End Sub
+
+    <Fact>
     Public Sub DocumentWithoutHeadingAsksAndNoKeepsAssistOff()
         Dim h As New HostRun()
         Dim out = h.Run(h.Doc("plain.doc"), "click=アシストボタン2", "answer=No")
         Assert.Contains("[dialog] 入力支援: 入力支援を開始しますか？", out)
+        Assert.Contains("アシストボタン2 [ ]", out)
         Assert.Contains("tab Tab1 (Calrolix) hidden", out)
         Assert.Contains("== hooks == keyboard 0, mouse 0", out)
         out = h.Run(h.Doc("plain.doc"), "click=アシストボタン2", "answer=Yes")

@@ -1,7 +1,6 @@
 ' Jobs 11, 12 and 30-36: typing assist and mark mode, through the host's keyboard and mouse with
 ' assist on. A click in the document comes first: it records the Word window (ActiveWindowHndle).
-' The specification has no 【書類名】 lines (with them the add-in finds no specification range) and
-' half-width signs (Mono's VB runtime cannot convert full-width digits, so their pick lists fail).
+' The specification has no 【書類名】 lines (with them the add-in finds no specification range).
 Imports System.IO
 Imports System.Text.RegularExpressions
 
@@ -168,6 +167,15 @@ Public Class TypingTests
         Dim h As New HostRun()
         Dim out = Pro(h, Doc(h), If(toggle, {"click=前記削除ボタン"}, {}).Concat({"click-at=" & pos, "type=前記本体は、前記ベルトを支持する。", "key=Enter"}).ToArray())
         Assert.True(out.Contains(expected), out)
+    End Sub
+
+    ' A new paragraph: indenting it keeps its range, so 上記 and 該 at its start go too.
+    <Fact>
+    Public Sub RemoveZenkiAtNewParagraphStart()
+        Dim h As New HostRun()
+        Dim out = Pro(h, Doc(h), "click=前記削除ボタン", "click-at=" & 回す + 1, "key=Enter", "type=上記本体は、該ベルトを支持する。", "key=Enter")
+        Assert.True(Line(out, "　本体は、ベルトを支持する。"), out)
+        Assert.Contains("color=", At(out, "本体は、ベルトを"))
     End Sub
 
     ' Job 12: 文連結 turned on with a selection joins its lines; while on, Enter after a sentence

@@ -151,6 +151,8 @@ Namespace Microsoft.Office.Interop.Word
                 If Not Docs.Contains(doc) Then Return
                 doc.Visible = True
                 _active = doc
+                ' The document's window comes to the front with the focus.
+                NativeMethods.FocusWindow = New IntPtr(doc.Win.Hwnd)
                 activation.Remove(doc)
                 activation.Add(doc)
             End SyncLock

@@ -268,14 +268,19 @@ Namespace Microsoft.Office.Interop.Word
             RawInsert(pos, s, fl)
         End Sub
 
-        ''' <summary>Replaces a..b by s as Range.Text does; returns where the new text starts.</summary>
+        ''' <summary>Replaces a..b by s as Range.Text does; returns where the new text starts. A
+        ''' range that began where the replaced text began still begins there.</summary>
         Friend Function Replace(a As Integer, b As Integer, s As String) As Integer
             Dim f = BaseFmt(a, b)
             Dim last As Boolean = b >= Length AndAlso a < Length
+            Dim starting = LiveRanges().Where(Function(r) r.s = a AndAlso r.e > a).ToList()
             Dim remain = DeleteSpan(a, b)
             Dim at As Integer = a + remain
             If last AndAlso at > Length - 1 Then at = Length - 1
             InsertText(at, s, f)
+            For Each r In starting
+                r.s = Math.Min(r.s, at)
+            Next
             Return at
         End Function
 

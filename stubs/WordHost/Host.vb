@@ -420,15 +420,19 @@ Public Module Host
         Next
     End Sub
 
+    ''' <summary>Word quits: it closes each open document (DocumentBeforeClose), then unloads the add-in.</summary>
     Private Sub Finish()
         PrintState()
         Try
+            For Each d As Document In app.Documents
+                d.Close()
+            Next
             If runtime IsNot Nothing Then runtime.Shutdown()
         Catch ex As Exception
             Report(ex)
         End Try
         Console.WriteLine("== quit ==")
-        Console.WriteLine("Word quit " & app.QuitCount & " time(s)")
+        Console.WriteLine("Word quit " & app.QuitCount & " time(s), hooks left: keyboard " & NativeMethods.HookCount(NativeMethods.WH_KEYBOARD) & ", mouse " & NativeMethods.HookCount(NativeMethods.WH_MOUSE))
         WinApp.Exit()
     End Sub
 
