@@ -22,9 +22,10 @@ Partial Module Assist
                     Exit Sub
                 End If
                 ' A bracket whose first character is a digit or 数, 表 or 化 is not treated as a
-                ' heading, and the search moves on to the text before it.
+                ' heading: it is blanked out, so the next search from the same start finds the
+                ' bracket before it.
                 If Not Mid(temp, 開始カッコの位置 + 1, 1) Like "[0-9０-９数表化]" Then Exit Do
-                temp = Left(temp, 開始カッコの位置)
+                Mid(temp, 開始カッコの位置, 1) = "　"
             Loop
 
             Dim 終了カッコの位置 As Integer
@@ -116,7 +117,7 @@ Partial Module Assist
                     ' The （PCT） marker is dropped from the chosen name before it is inserted.
                     objStr = 特許文献リスト(iGet).名称.Replace("（PCT）", "")
                     If objStr.Equals("【非特許文献】") Then
-                        文字を挿入する("【先行技術文献】" & vbCr & "　" & "【非特許文献】" & vbCr & "　　" & objStr & vbCr, False, True)
+                        文字を挿入する("【先行技術文献】" & vbCr & "　" & "【非特許文献】" & vbCr & "　　" & "【非特許文献１】" & vbCr, False, True)
                     Else
                         文字を挿入する("【先行技術文献】" & vbCr & "　" & "【特許文献】" & vbCr & "　　" & objStr & vbCr, False, True)
                     End If

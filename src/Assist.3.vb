@@ -271,7 +271,7 @@ Partial Module Assist
                         ' Mid is 1-based, so 開始位置 + 1 reads the four characters from the 0-based
                         ' document position.
                         Dim GetPositon As String = Mid(Description, 開始位置 + 1, 4)
-                        Dim ressaku_null_str As String = LTrim(GetPositon)
+                        Dim ressaku_null_str As String = GetPositon
                         ' Figure captions get two leading spaces and other lines get one. Lines
                         ' containing a period are left unchanged.
                         If (TopLetter.Contains("【図")) Then
@@ -354,9 +354,10 @@ Partial Module Assist
             ReplaceWildRng("当該", "", objRng)
         End If
         ' This runs after "当該" so that the whole word goes; run first, it would leave "当" behind.
+        ' A 該 followed by 当 is the word 該当 and stays.
         If objRng.Text.Contains("該") Then
             '該
-            ReplaceWildRng("該", "", objRng)
+            ReplaceWildRng("該([!当])", "\1", objRng)
         End If
         If objRng.Text.Contains("上記") Then
             '上記

@@ -103,6 +103,7 @@ Partial Module Assist
                                 End If
                             End If
                         End If
+                        Definition.objDoc.Range(sS, sE).Select()
                     End If ''↑カーソル位置までの文字列を取得してアンテセデント部分をセット
 
                     If String.IsNullOrEmpty(strAntecedent) AndAlso Not String.IsNullOrEmpty(str01) Then
@@ -149,9 +150,9 @@ Partial Module Assist
                         Else
                             strAntecedent = Left(strAntecedent, Len(strAntecedent) - 1) & "及び" & Itm(UBound(Itm)).要素名 & "を有する。"
                         End If
-                        ' Everything from "◆" onward in the last modifier is discarded.
+                        ' Everything from "◆" onward in the last modifier is discarded; the full stop stays.
                         Dim i2 As Integer = InStr(1, Itm(UBound(Itm)).修飾語, "◆", CompareMethod.Binary)
-                        If i2 > 0 Then Itm(UBound(Itm)).修飾語 = Left(Itm(UBound(Itm)).修飾語, i2 - 1)
+                        If i2 > 0 Then Itm(UBound(Itm)).修飾語 = Left(Itm(UBound(Itm)).修飾語, i2 - 1) & "。"
                         ' If the last element has no name, a short modifier without 前記 or 該 is
                         ' dropped as a closing phrase rather than a feature.
                         If String.IsNullOrEmpty(Itm(UBound(Itm)).要素名) AndAlso Len(Itm(UBound(Itm)).修飾語) < 15 AndAlso
@@ -458,7 +459,7 @@ Partial Module Assist
                             Dim s() As String = Split(prevReg(j).符号, "、")
                             For k As Integer = 0 To UBound(s)
                                 If InStr(検索対象文字列, prevReg(j).名称 & s(k), CompareMethod.Text) = 0 Then
-                                    prevReg(j).符号 = prevReg(j).符号.Replace(s(k), "")
+                                    prevReg(j).符号 = ("、" & prevReg(j).符号 & "、").Replace("、" & s(k) & "、", "、")
                                     flg = True
                                 End If
                             Next
@@ -466,7 +467,7 @@ Partial Module Assist
                                 ' The two passes reduce runs of up to four commas to one.
                                 prevReg(j).符号 = prevReg(j).符号.Replace("、、", "、")
                                 prevReg(j).符号 = prevReg(j).符号.Replace("、、", "、")
-                                If Len(prevReg(j).符号) > 2 Then
+                                If Len(prevReg(j).符号) > 1 Then
                                     If Left(prevReg(j).符号, 1).Equals("、") Then
                                         prevReg(j).符号 = Right(prevReg(j).符号, Len(prevReg(j).符号) - 1)
                                     End If

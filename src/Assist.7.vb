@@ -358,7 +358,7 @@ Partial Module Assist
             であるの左を削除する = Right(Letter, Len(Letter) - p - 2)
         End If
         p = InStr(Letter, "として")
-        If p > 0 Then
+        If p > 0 AndAlso Mid(Letter, p, 4) <> "としての" Then
             であるの左を削除する = Right(Letter, Len(Letter) - p - 2)
         End If
     End Function

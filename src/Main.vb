@@ -359,15 +359,18 @@ Friend Class Main
         End If
         Definition.UndoStart()
         画面更新を停止する(True)
-        With objDoc
-            ' Accepts every revision in the document, not only those in the selection.
-            .Revisions.AcceptAll()
-            If .Comments.Count > 0 Then
-                .DeleteAllComments()
-            End If
-        End With
-        画面更新を開始する()
-        Definition.UndoStop()
+        Try
+            With objDoc
+                ' Accepts every revision in the document, not only those in the selection.
+                .Revisions.AcceptAll()
+                If .Comments.Count > 0 Then
+                    .DeleteAllComments()
+                End If
+            End With
+        Finally
+            画面更新を開始する()
+            Definition.UndoStop()
+        End Try
     End Sub
 
     Private Sub 特許願書ボタン_Click() Handles 特許願書ボタン.Click
@@ -821,9 +824,10 @@ Friend Class Main
             objSelect = objDoc.ActiveWindow.Selection
         End If
         ' The ribbon has already flipped Checked when Click fires, so True means the mark has just
-        ' been turned on. When the document check returns True, nothing else is set.
+        ' been turned on. When the document check returns True, the mark is turned back off.
         If マークボタン1.Checked = True Then
             If Definition.表や画像がドキュメントにあって使用できないドキュメント(Definition.GetDescription()) = True Then
+                マークボタン1.Checked = False
             Else
                 マークボタン1.Checked = True
                 マークボタン2.Checked = True
@@ -888,10 +892,11 @@ Friend Class Main
         If objSelect Is Nothing Then
             objSelect = objDoc.ActiveWindow.Selection
         End If
-        ' The two mark buttons are kept in step, so アシストボタン1... rather, マークボタン1.Checked still
-        ' holds the state before this click. False here means the user is turning the mark on.
+        ' The two mark buttons are kept in step, so マークボタン1.Checked still holds the state before
+        ' this click. False here means the user is turning the mark on.
         If マークボタン1.Checked = False Then
             If Definition.表や画像がドキュメントにあって使用できないドキュメント(Definition.GetDescription()) = True Then
+                マークボタン2.Checked = False
             Else
                 マークボタン1.Checked = True
                 マークボタン2.Checked = True

@@ -85,6 +85,17 @@ Public Class TypingTests
         Assert.Contains("[dialog] 決定=ENTER, 解除=ESC: " & items & vbLf, out)
     End Sub
 
+    ' A sign deleted from the text leaves the name's register entry with the signs still there,
+    ' however they are written: 2 goes and 12 stays; 3 goes and 2 stays.
+    <Theory>
+    <InlineData("ノズル2と、ノズル12と", 4, "ノズル12")>
+    <InlineData("ノズル2と、ノズル3と", 10, "ノズル2")>
+    Public Sub DeletedSignLeavesTheOthers(nozzles As String, deleteAt As Integer, typed As String)
+        Dim h As New HostRun()
+        Dim out = Assist(h, Doc(h, Spec.Replace("回す。", "回す。" & nozzles & "を備える。")), "click-at=" & 回す + deleteAt + 1, "key=Back", "key=Right", "click-at=" & 回す, "type=ノズル", "key=Escape")
+        Assert.True(Text(out).Contains("駆動ローラ40を回す" & typed & "。"), out)
+    End Sub
+
     ' Job 31: 【 on a new line after a heading gives the next heading; an opening bracket gets its
     ' partner; a figure description goes on with the next figure; a document name at the start.
     <Theory>
@@ -102,6 +113,15 @@ Public Class TypingTests
         Dim h As New HostRun()
         Dim out = Assist(h, Doc(h, vbLf), "click-at=0", "type=特許願", "key=Enter")
         Assert.True(Line(out, "【書類名】特許願"), out)
+    End Sub
+
+    ' 【非特許文献】 chosen after 【背景技術】 is followed by its first numbered entry.
+    <Fact>
+    Public Sub NonPatentLiteratureAfterBackgroundArt()
+        Dim h As New HostRun()
+        Dim file = Doc(h, Spec.Replace("【図面の簡単な説明】", "【背景技術】" & vbLf & "　従来の搬送装置がある。" & vbLf & "【図面の簡単な説明】"))
+        Dim out = Assist(h, file, "click-at=68", "key=Enter", "type=【", "key=Down", "key=Down", "key=Down", "key=Down", "key=Enter")
+        Assert.True(Text(out).Contains(vbCr & "【先行技術文献】" & vbCr & "　【非特許文献】" & vbCr & "　　【非特許文献１】" & vbCr & "【図面"), out)
     End Sub
 
     ' Job 32: what is typed is coloured when the paragraph ends: a name without a sign as a warning,
@@ -176,6 +196,14 @@ Public Class TypingTests
         Dim out = Pro(h, Doc(h), "click=前記削除ボタン", "click-at=" & 回す + 1, "key=Enter", "type=上記本体は、該ベルトを支持する。", "key=Enter")
         Assert.True(Line(out, "　本体は、ベルトを支持する。"), out)
         Assert.Contains("color=", At(out, "本体は、ベルトを"))
+    End Sub
+
+    ' 該 goes, but not from the word 該当.
+    <Fact>
+    Public Sub RemoveZenkiKeepsGaitou()
+        Dim h As New HostRun()
+        Dim out = Pro(h, Doc(h), "click=前記削除ボタン", "click-at=" & 回す + 1, "type=該本体は、該当するベルトを支持する。", "key=Enter")
+        Assert.True(out.Contains("駆動ローラ40を回す。本体は、該当するベルトを支持する。"), out)
     End Sub
 
     ' Job 12: 文連結 turned on with a selection joins its lines; while on, Enter after a sentence
