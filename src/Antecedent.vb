@@ -136,10 +136,10 @@ Partial Module Antecedent
 
                 Claim = 各請求項の最後にマルがないかチェックする(Claim)
 
-                ' ClaimTail is filled only by 末尾を取得する further down, so every entry is still empty
-                ' here. InStr then returns 1 for QEnd, and the 30-character window in
-                ' 引用クレーム番号と開始位置を取得する never rejects a reference. 末尾を取得する also reads the 独立項 flags
-                ' set by this call, so the two calls cannot simply swap places.
+                ' Known fault: ClaimTail is still empty here, as 末尾を取得する fills it further down from
+                ' the 独立項 flags that this call sets. QEnd is therefore 1, and the 30-character window
+                ' in 引用クレーム番号と開始位置を取得する, meant to drop a 請求項 far before the tail, rejects
+                ' nothing.
                 foundMulti = クレーム展開処理をする(Claim, ClaimTail, ClaimMaps, foundMultiMulti, MultiMulti)
 
 
@@ -1839,6 +1839,7 @@ ErrTag1:
                                     Dim PosTemp As Integer = InStr(1, QueueTemp, .検索用, vbBinaryCompare)
                                     Dim TempLeft As String = Left(QueueTemp, PosTemp)
 
+                                    QueueFinalPos = 0
                                     If Not .辞書に登録された名称 Then
                                         QueueFinalPos = InStr(TempLeft, objects, vbBinaryCompare)
                                     End If
@@ -2129,9 +2130,9 @@ ErrTag1:
             Return 名称
         End If
         '末尾で使われている名称を含む場合
-        For n = 1 To UBound(名称)
+        For n = 0 To UBound(名称)
 
-            For i = 1 To UBound(末尾リスト)
+            For i = 0 To UBound(末尾リスト)
                 ' A name that is itself a claim tail has its error cleared.
                 If 名称(n).検索用 = "■" & 末尾リスト(i) & "■" Then
                     名称(n).エラー種別 = ""

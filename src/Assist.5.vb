@@ -234,7 +234,7 @@ Partial Module Assist
       着色していい = True
     ElseIf Mid(Description, 先頭位置 - 3, 2) = "当該" Then
       着色していい = True
-    ElseIf Mid(Description, 先頭位置 - 3, 1) = "該" Then
+    ElseIf Mid(Description, 先頭位置 - 2, 1) = "該" Then
       着色していい = True
     ElseIf Mid(Description, 先頭位置 - 2, 1) Like "[ぁ-ん]" Then
       着色していい = True

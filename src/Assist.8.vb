@@ -90,12 +90,12 @@ Partial Module Assist
         If クレーム範囲.開始 < 選択位置 AndAlso
                 選択位置 < クレーム範囲.終了 Then
 
-            ' In the claims, a typed "、", "該" or "。", or 前記/上記/当該 followed by a paragraph mark,
-            ' runs claim assist at once. Other input goes to JumpMB, where the usage-time check
-            ' runs before the same claim assist.
-            If Regex.IsMatch(Mid(直前の3文字, 2, 1), "、|該|。|vbcr") = False Then
+            ' In the claims, a typed "、", "該", "。" or paragraph mark, or 前記/上記/当該 followed by a
+            ' paragraph mark, runs claim assist at once. Other input goes to JumpMB, where the
+            ' usage-time check runs before the same claim assist.
+            If Regex.IsMatch(Mid(直前の3文字, 2, 1), "、|該|。|" & vbCr) = False Then
                 If Regex.IsMatch(Left(直前の3文字, 2), "前記|上記|当該") = False OrElse
-                Mid(直前の3文字, 3, 1).Equals(vbCr, StringComparison.Ordinal) = False Then
+                Mid(Description, 選択位置 + 1, 1).Equals(vbCr, StringComparison.Ordinal) = False Then
                     GoTo JumpMB
                 End If
             End If
@@ -125,7 +125,7 @@ Partial Module Assist
                 ' An opening bracket gets its closing partner, so colouring starts one character
                 ' later, after the inserted character.
                 If Right(直前の8文字, 1) Like "[（(「『［<]" Then
-                    Call 括弧を補完する(Right(直前の3文字, 1), False)
+                    Call 括弧を補完する(Right(直前の8文字, 1), False)
                     Call 入力した文字の色を変更する(選択位置 + 1, True, 10)
                     Call アシスト実行の終了処理を行う()
                     Return
@@ -273,8 +273,8 @@ JumpMB:
 
         ' The full keyword list is rebuilt off the UI thread. event2 marks it as running, and
         ' failures leave Register unchanged.
+        event2 = True
         Await Task.WhenAll(Task.Run(Sub()
-                                        event2 = True
                                         Try
                                             Register = キーワードリストを取得する(NoRevDescription, NoRevDescription, True, False)
                                         Catch

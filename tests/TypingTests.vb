@@ -104,6 +104,16 @@ Public Class TypingTests
         Assert.True(Line(out, "【書類名】特許願"), out)
     End Sub
 
+    ' Job 31: outside the specification and the abstract (the sample's description, as the add-in
+    ' finds no specification range in a document with 【書類名】 lines) an opening bracket typed in
+    ' the middle of a line gets its own partner.
+    <Fact>
+    Public Sub BracketOutsideTheSpecification()
+        Dim h As New HostRun()
+        Dim out = Assist(h, h.Doc("spec.doc"), "click-at=90", "type=（", "type=図示略")
+        Assert.Contains("本体１０（図示略）と、", Text(out))
+    End Sub
+
     ' Job 32: what is typed is coloured when the paragraph ends: a name without a sign as a warning,
     ' a name with its sign as a keyword.
     <Fact>
@@ -132,6 +142,16 @@ Public Class TypingTests
         Else
             Assert.Contains("color=" & colour, found)
         End If
+    End Sub
+
+    ' Job 33: claim 1's subject (its tail), named again without 前記 in a claim citing it, is no error.
+    <Fact>
+    Public Sub ClaimAssistSubjectOfClaim1()
+        Dim h As New HostRun()
+        Dim claims = Spec.Replace("備える搬送装置。" & vbLf, "備える搬送装置。" & vbLf & "【請求項２】" & vbLf &
+                                  "請求項１に記載の搬送装置において、前記駆動モータは、下部に設けられる搬送装置。" & vbLf)
+        Dim out = Assist(h, Doc(h, claims), "click-at=304", "type=搬送装置の")
+        Assert.Contains("color=wdColorLightYellow", At(out, "搬送装置の下部"))
     End Sub
 
     ' Job 34: a deletion in the claims is checked when the caret leaves by an arrow (the basis of
