@@ -125,7 +125,7 @@ Partial Module Assist
                 ' An opening bracket gets its closing partner, so colouring starts one character
                 ' later, after the inserted character.
                 If Right(直前の8文字, 1) Like "[（(「『［<]" Then
-                    Call 括弧を補完する(Right(直前の3文字, 1), False)
+                    Call 括弧を補完する(Right(直前の8文字, 1), False)
                     Call 入力した文字の色を変更する(選択位置 + 1, True, 10)
                     Call アシスト実行の終了処理を行う()
                     Return
@@ -273,8 +273,8 @@ JumpMB:
 
         ' The full keyword list is rebuilt off the UI thread. event2 marks it as running, and
         ' failures leave Register unchanged.
+        event2 = True
         Await Task.WhenAll(Task.Run(Sub()
-                                        event2 = True
                                         Try
                                             Register = キーワードリストを取得する(NoRevDescription, NoRevDescription, True, False)
                                         Catch
