@@ -167,6 +167,7 @@ Partial Module Definition
         If objApp Is Nothing Then objApp = Globals.ThisAddIn.Application
         If アクティブドキュメントに切り替える Then
             objDoc = objApp.ActiveDocument
+            objSelect = objDoc.ActiveWindow.Selection
         End If
         If objDoc Is Nothing Then objDoc = objApp.ActiveDocument
         If objSelect Is Nothing Then
@@ -350,6 +351,7 @@ Partial Module Definition
         If 明細書範囲.開始 = 0 AndAlso 明細書範囲.終了 = 0 Then
             範囲.開始 = 0
             範囲.終了 = Len(Description)
+            Return 範囲
         End If
 
         If 明細書範囲.開始 < クレーム範囲.開始 Then
@@ -421,10 +423,10 @@ Partial Module Definition
         Do
             Startposition = InStr(Startposition + 3, NoRevDescription, "【図", vbTextCompare)
             If Startposition = 0 Then Exit Do
-            ReDim Preserve 図面の説明(DrawBegin)
             If Startposition > 実施形態範囲.開始 Then
                 Exit Do
             Else
+                ReDim Preserve 図面の説明(DrawBegin)
                 Endposition = InStr(Startposition, NoRevDescription, "】", vbTextCompare)
                 IndexOfDrawings = IndexOfDrawings & Mid(NoRevDescription, Startposition, Endposition - Startposition + 1)
                 Endposition = InStr(Startposition, NoRevDescription, vbCr, vbTextCompare)

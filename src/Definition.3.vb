@@ -277,7 +277,7 @@ Partial Module Definition
         End If
         Dim 開始位置 As Integer = InStrRev(サーチ対象, 検出文字)
         If 開始位置 = 0 Then
-            Return 検出文字
+            Return サーチ対象
         Else
             If 検出文字を含む Then
                 ' For "ab/cd" and "/", True gives "cd" and False gives "/cd". With a longer

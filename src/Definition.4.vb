@@ -202,6 +202,9 @@ Partial Module Definition
 
         Catch
 
+            If bolTrackRevisions Then
+                objDoc.TrackRevisions = True
+            End If
             Return False
 
         End Try

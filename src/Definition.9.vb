@@ -115,7 +115,7 @@ Partial Module Definition
                                   End Sub)
 
 
-                Dim tasks As Task() = {t1, t2, t4}
+                Dim tasks As Task() = {t1, t2, t3, t4}
                 Await Task.WhenAll(tasks).ConfigureAwait(False)
             End If
         Else

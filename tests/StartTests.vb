@@ -44,6 +44,24 @@ Public Class StartTests
     End Sub
 
     <Fact>
+    Public Sub SwitchingBackToADocumentActsOnItsSelection()
+        Dim h As New HostRun()
+        ' Two specifications without 【書類名】 lines, each with assist on from its own start.
+        Dim text = String.Join(vbLf, File.ReadAllLines(h.Doc("spec.doc")).Where(Function(l) Not l.StartsWith("【書類名】"))) & vbLf
+        Dim a = Path.Combine(h.Work, "a.doc"), b = Path.Combine(h.Work, "b.doc")
+        File.WriteAllText(a, text)
+        File.WriteAllText(b, text.Replace("搬送装置", "処理装置"))
+        h.Run(a, "click=アシストボタン2")
+        h.Run(b, "click=アシストボタン2")
+        ' b is opened, the user goes to a and back to b, and inserts the sign table there.
+        Dim out = h.Run(a, "open=" & b, "open=" & a, "open=" & b, "click-at=0", "click=符号一覧ボタン")
+        Dim docB = out.Substring(out.LastIndexOf("-- " & b & " (active)"))
+        Dim docA = out.Substring(out.LastIndexOf("-- " & a), out.LastIndexOf("-- " & b) - out.LastIndexOf("-- " & a))
+        Assert.Contains("  １･･･処理装置" & vbLf, docB.Replace(vbCr, ""))
+        Assert.DoesNotContain("･･･", docA)
+    End Sub
+
+    <Fact>
     Public Sub DocumentOpenedLaterStartsWithAssistOn()
         Dim h As New HostRun()
         Dim spec = h.Doc("spec.doc")
