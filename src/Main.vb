@@ -744,12 +744,10 @@ Friend Class Main
             If objApp Is Nothing Then
                 objApp = Globals.ThisAddIn.Application
             End If
-            ' objDoc is refreshed on every click so that it follows the active document. objApp
-            ' and objSelect are set only while they are Nothing.
+            ' objDoc and objSelect are refreshed on every click so that they follow the active
+            ' document. objApp is set only while it is Nothing.
             objDoc = objApp.ActiveDocument
-            If objSelect Is Nothing Then
-                objSelect = objDoc.ActiveWindow.Selection
-            End If
+            objSelect = objDoc.ActiveWindow.Selection
             ' Returns before any initialisation or registry change when switching is not allowed.
             If Assist.入力支援を切り替えてよいか(アシストボタン1) = False Then Exit Sub
             Mainによる初期設定をする()
@@ -820,9 +818,7 @@ Friend Class Main
             objApp = Globals.ThisAddIn.Application
         End If
         objDoc = objApp.ActiveDocument
-        If objSelect Is Nothing Then
-            objSelect = objDoc.ActiveWindow.Selection
-        End If
+        objSelect = objDoc.ActiveWindow.Selection
         ' The ribbon has already flipped Checked when Click fires, so True means the mark has just
         ' been turned on. When the document check returns True, the mark is turned back off.
         If マークボタン1.Checked = True Then
@@ -889,9 +885,7 @@ Friend Class Main
             objApp = Globals.ThisAddIn.Application
         End If
         objDoc = objApp.ActiveDocument
-        If objSelect Is Nothing Then
-            objSelect = objDoc.ActiveWindow.Selection
-        End If
+        objSelect = objDoc.ActiveWindow.Selection
         ' The two mark buttons are kept in step, so マークボタン1.Checked still holds the state before
         ' this click. False here means the user is turning the mark on.
         If マークボタン1.Checked = False Then
@@ -1000,9 +994,7 @@ Friend Class Main
             objApp = Globals.ThisAddIn.Application
         End If
         objDoc = objApp.ActiveDocument
-        If objSelect Is Nothing Then
-            objSelect = objDoc.ActiveWindow.Selection
-        End If
+        objSelect = objDoc.ActiveWindow.Selection
         Definition.BackwardKeyword()
     End Sub
 
@@ -1011,9 +1003,7 @@ Friend Class Main
             objApp = Globals.ThisAddIn.Application
         End If
         objDoc = objApp.ActiveDocument
-        If objSelect Is Nothing Then
-            objSelect = objDoc.ActiveWindow.Selection
-        End If
+        objSelect = objDoc.ActiveWindow.Selection
         Definition.ForwardKeyword()
     End Sub
 
@@ -1022,9 +1012,7 @@ Friend Class Main
             objApp = Globals.ThisAddIn.Application
         End If
         objDoc = objApp.ActiveDocument
-        If objSelect Is Nothing Then
-            objSelect = objDoc.ActiveWindow.Selection
-        End If
+        objSelect = objDoc.ActiveWindow.Selection
         Definition.AddSign()
     End Sub
 
@@ -1034,9 +1022,7 @@ Friend Class Main
             objApp = Globals.ThisAddIn.Application
         End If
         objDoc = objApp.ActiveDocument
-        If objSelect Is Nothing Then
-            objSelect = objDoc.ActiveWindow.Selection
-        End If
+        objSelect = objDoc.ActiveWindow.Selection
         ゾンビプロセスを強制終了する()
         ' This is paired with ScreenUpdatingToTrue at the end of the method.
         ScreenUpdatingToFalse()
