@@ -110,6 +110,12 @@ Partial Module Definition
             Exit Sub
         End If
 
+        If 図題.Length > 画像ファイル.Length Then
+            MsgBox("図面の画像ファイルの数と明細書の図面の数が一致しません。")
+            EndProc(False, True, True)
+            Exit Sub
+        End If
+
         Dim RefKeyword(UBound(画像ファイル)) As Keyword
         For i As Integer = 0 To UBound(画像ファイル)
             RefKeyword(i).符号 = System.IO.Path.GetFileName(画像ファイル(i))
@@ -270,6 +276,7 @@ Partial Module Definition
                 開始位置 = InStr(開始位置 + 1, Description, "【", CompareMethod.Text)
                 If 開始位置 = 0 OrElse 開始位置 > Len(Description) Then Exit Do
                 終了位置 = InStr(開始位置, Description, "】", CompareMethod.Text)
+                If 終了位置 = 0 Then Exit Do
                 ReDim Preserve 結果(件数)
                 結果(件数).名前 = Mid(Description, 開始位置, 終了位置 - 開始位置 + 1)
                 結果(件数).開始 = 開始位置
@@ -315,6 +322,8 @@ Partial Module Definition
                     End If
                     If Not ReplaceWild("　【[０-９0-9][０-９0-9][０-９0-9][０-９0-9]】" & vbCr, "") Then
                         MsgBox("エラーが発生しました。この機能はお使いいただけません。")
+                        EndProc(True, True, True)
+                        objApp.ActiveWindow.DisplayVerticalScrollBar = スクロールバー表示
                         IgnoreWindowselectchange = False
                         Exit Sub
                     End If
@@ -375,6 +384,7 @@ Partial Module Definition
                     ReplaceWildColor(正規数字, EmbNumeric, 0, 0)
                 End If
             Catch
+                MsgBox("エラーが発生しました。この機能はお使いいただけません。")
             End Try
 
             EndProc(True, True, True)

@@ -36,6 +36,8 @@ Partial Friend Module Definition
             Next
         Next
 
+        ' Word moves into headers and footers only in print view, so that view is set first.
+        windows.View.Type = viewtype
         objApp.ActiveWindow.ActivePane.View.SeekView = indexWdSeekFooter
 
         objSelect.ParagraphFormat.Alignment = indexParagraphAlignment
@@ -46,17 +48,17 @@ Partial Friend Module Definition
         objSelect.Fields.Add(objSelect.Range, WdFieldType.wdFieldEmpty, "NUMPAGES ", True)
         objApp.ActiveWindow.ActivePane.View.SeekView = indexWdSeekView
         strDocumentname = objDoc.FullName
-        ' This keeps the text between the last "\" and the first "." in the full path. For
-        ' example, "C:\work\draft.docx" gives last "\" = 8 and first "." = 14, so Mid(…, 9, 5) =
-        ' "draft". An unsaved document with no "\" keeps FullName as it is.
+        ' This keeps the text between the last "\" and the first "." after it in the full path. For
+        ' example, "C:\work\draft.docx" gives last "\" = 8 and first "." after it = 14, so Mid(…,
+        ' 9, 5) = "draft"; a dot in a folder name is passed over. An unsaved document with no "\"
+        ' keeps FullName as it is.
         If InStr(strDocumentname, "\") > 0 Then
-            strDocumentname = Mid(strDocumentname, InStrRev(strDocumentname, "\") + 1, InStr(strDocumentname, ".") - InStrRev(strDocumentname, "\") - 1)
+            strDocumentname = Mid(strDocumentname, InStrRev(strDocumentname, "\") + 1, InStr(InStrRev(strDocumentname, "\"), strDocumentname, ".") - InStrRev(strDocumentname, "\") - 1)
         End If
         objApp.ActiveWindow.ActivePane.View.SeekView = indexWdSeekPage
         objSelect.ParagraphFormat.Alignment = indexParagraphAlignmentLeft
         objSelect.Text = strDocumentname
         objApp.ActiveWindow.ActivePane.View.SeekView = indexWdSeekView
-        windows.View.Type = viewtype
         EndProc(True, True, True)
         IgnoreWindowselectchange = False
     End Sub
@@ -92,7 +94,8 @@ Partial Friend Module Definition
         tempdoc.Range(0, 0).Select()
         Dim r As Microsoft.Office.Interop.Word.Range
 
-        For Each obj校閲 As Revision In tempdoc.Revisions
+        ' The revisions are listed first: accepting one changes the live collection.
+        For Each obj校閲 As Revision In tempdoc.Revisions.Cast(Of Revision)().ToList()
             r = obj校閲.Range
             Select Case obj校閲.Type
                 ' Inserted text is underlined and then accepted, so it stays in the copy as plain
@@ -101,11 +104,11 @@ Partial Friend Module Definition
                     r.Font.Underline = indexWdUnderline_wdUnderlineSingle
                     r.Revisions.AcceptAll()
                 Case tindexWdRevisionType_wdRevisionDelete
-                    ' If the character before the deletion in the copy is not underlined and no
-                    ' revision follows, the range is widened by one character on each side. After
-                    ' the deleted text is accepted away, the neighbouring characters are left
+                    ' If the deletion starts the copy or the character before it is not underlined,
+                    ' and no revision follows, the range is widened by one character on each side.
+                    ' After the deleted text is accepted away, the neighbouring characters are left
                     ' underlined to mark where the deletion was.
-                    If tempdoc.Range(r.Start - 1, r.Start).Font.Underline = indexWdUnderline_wdUnderlineNone _
+                    If (r.Start = 0 OrElse tempdoc.Range(r.Start - 1, r.Start).Font.Underline = indexWdUnderline_wdUnderlineNone) _
                             And tempdoc.Range(r.End, r.End + 1).Revisions.Count = 0 Then
                         r.MoveStart(WdUnits.wdCharacter, -1)
                         r.MoveEnd(WdUnits.wdCharacter, 1)
@@ -385,8 +388,7 @@ Partial Friend Module Definition
                                             OrElse Not 文字を置き換える(0, 0, "、" + Replacetext + "、") Then
 
                                                 ' 及び or 又は is adjacent without commas here. It is
-                                                ' turned into a single "、"; a following 又は is not
-                                                ' matched.
+                                                ' turned into a single "、".
                                                 If Previous2Text = "及び" OrElse Previous2Text = "又は" Then
                                                     NewPreviousOffset = -2
                                                     NewFollowingOffset = 0
@@ -396,7 +398,7 @@ Partial Friend Module Definition
                                                     NewFollowingOffset = 1
                                                 End If
 
-                                                If FollowingText = "及び" Then
+                                                If FollowingText = "及び" OrElse FollowingText = "又は" Then
                                                     NewPreviousOffset = 0
                                                     NewFollowingOffset = 2
                                                 End If

@@ -59,10 +59,9 @@ Partial Module Definition
                     BusyOpenClose = True
                     CopyDoc = objApp.Documents.Add(, , , False)
                     BusyOpenClose = False
-                Else
-                    If String.IsNullOrEmpty(Description) Then Exit Sub
-                    CopyDoc.Range.FormattedText = objDoc.Range.FormattedText
                 End If
+                If String.IsNullOrEmpty(Description) Then Exit Sub
+                CopyDoc.Range.FormattedText = objDoc.Range.FormattedText
                 CopyDoc.SaveAs2(TempFullPath, FileFormat:=WdSaveFormat.wdFormatDocumentDefault, LockComments:=False, Password:="", AddToRecentFiles:=False, WritePassword:="", ReadOnlyRecommended:=False, EmbedTrueTypeFonts:=False, SaveNativePictureFormat:=False, SaveFormsData:=False, SaveAsAOCELetter:=False, CompatibilityMode:=0)
             Catch
             End Try
@@ -154,6 +153,8 @@ Partial Module Definition
                 UndoStop()
                 CursorClear()
             Catch
+                UndoStop()
+                CursorClear()
             End Try
         End If
         画面更新を開始する()

@@ -224,6 +224,11 @@ Public Class RibbonTests
             Environment.SetEnvironmentVariable("TMPDIR", h2.Home)
             out = h2.Run(Write(h2, "b.doc", Spec), "click=アシストボタン2", "click-at=154", "type=終わり。", "key=Enter", "behind=復活ボタン")
             Assert.Contains("[dialog] WordAddIn1: バックアップファイルが保存されていません", out)
+            ' Revived right after 自動保存 is turned on: the backup holds the document, not an empty one.
+            Dim h3 As New HostRun()
+            Environment.SetEnvironmentVariable("TMPDIR", h3.Home)
+            out = h3.Run(Write(h3, "b.doc", Spec), "click=アシストボタン2", "behind=自動保存ボタン", "behind=復活ボタン")
+            Assert.Contains("ベルトを支持する。", out.Substring(out.IndexOf("-- " & Desktop(h3, "PatentBoothRestoredDocument.docx") & " (active)")))
         Finally
             Environment.SetEnvironmentVariable("TMPDIR", tmp)
         End Try
@@ -256,6 +261,9 @@ Public Class RibbonTests
         Assert.Contains("  搬送装置１は、駆動モータ２０と、ベルト３０とを備える。", copy)
         Assert.Contains("    [75-76) underline=wdUnderlineSingle size=12" & vbLf & "    [76-77) color=wdColorRose underline=wdUnderlineSingle", copy)
         Assert.Contains("    [30-32) size=12 del", out.Substring(0, out.IndexOf("-- 文書1")))
+        ' A deletion at the start of the document: the character after it is underlined.
+        out = New HostRun().Run(d, "click=アシストボタン2", "track=on", "select=0-1", "key=Delete", "behind=変更履歴から下線ボタン").Replace(vbCr, "")
+        Assert.Contains("-- 文書1" & vbLf & "document 文書1 (modified), track changes off" & vbLf & "  発明の名称】搬送装置" & vbLf & "    [0-1) underline=wdUnderlineSingle", out)
     End Sub
 
     <Fact>
@@ -291,6 +299,8 @@ Public Class RibbonTests
         out = h.Run(g, "behind=意匠出願ファイル出力ボタン", "files=" & fig("図1.png") & ";" & fig("図2.png"))
         html = File.ReadAllText(Path.Combine(h.Work, "DesignApplication.htm"), Encoding.GetEncoding("Shift_JIS"))
         Assert.Contains("【正面図】<br>" & vbCr & "<IMG SRC=""図1.png"" ><br>" & vbCr & "【背面図】<br>" & vbCr & "<IMG SRC=""図2.png"" ><br>", html)
+        out = h.Run(g, "behind=意匠出願ファイル出力ボタン", "files=" & fig("図1.png"))
+        Assert.Contains("[dialog] WordAddIn1: 図面の画像ファイルの数と明細書の図面の数が一致しません。", out)
         Assert.Contains("[dialog] WordAddIn1: 【書類名】図面の欄、又はそれに続く図題を検出できませんでした。", h.Run(d, "behind=意匠出願ファイル出力ボタン"))
     End Sub
 
