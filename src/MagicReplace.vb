@@ -44,7 +44,7 @@ Module MagicReplace
         If SelectionStart = SelectionEnd Then
             If Definition.objDoc.Range(SelectionStart, SelectionStart).Font.Color = Definition.ReplaceMyFont Then
                 選択範囲を拡張する(SelectionStart, SelectionEnd, "[一-鶴ァ-ヴぁ-んＡ-Ｚａ-ｚA-Za-zΑ-Ωα-ω０-９0-9ー－]")
-                If Definition.objDoc.Range(SelectionStart - 1, SelectionStart).Text = "、" Then
+                If SelectionStart > 0 AndAlso Definition.objDoc.Range(SelectionStart - 1, SelectionStart).Text = "、" Then
                     If Definition.objDoc.Range(SelectionEnd, SelectionEnd + 1).Text = "、" Then
                         SelectionStart = SelectionStart - 1
                     End If
@@ -54,8 +54,8 @@ Module MagicReplace
             End If
         End If
         ' A term must be 2 to 80 characters long. This also rejects a caret that 選択範囲を拡張する could
-        ' not widen.
-        If SelectionEnd - SelectionStart <= 1 OrElse SelectionEnd - SelectionStart > 80 Then
+        ' not widen, and, as above, a term widened to the very start of the text.
+        If SelectionStart = 0 OrElse SelectionEnd - SelectionStart <= 1 OrElse SelectionEnd - SelectionStart > 80 Then
             Assist.アシスト実行の終了処理を行う()
             Exit Sub
         End If
@@ -128,8 +128,10 @@ Module MagicReplace
             置換他範囲(i).終了 = ReplaceRanges(i).End
         Next
 
-        ' Set before marking, so the mode stays on even if the formatting below fails.
+        ' Set before marking, so the mode stays on even if the formatting below fails. Each run
+        ' counts its unchanged calls from 0.
         RunMagicReplace = True
+        Definition.MagicReplaceLoopCounter = 0
         Try
             For Each 他範囲 In 置換他範囲
                 SetFrame2(他範囲, Definition.ReplaceOtherFrames, Definition.ReplaceOtherFonts)
@@ -157,13 +159,13 @@ Module MagicReplace
         ' The mode ends when a line break was just typed or the caret has left ExOriginalRange.
         If (改行された AndAlso Definition.objDoc.Range(Definition.選択位置 - 1, Definition.選択位置).Text = Chr(13)) OrElse
            Definition.選択位置 < ExOriginalRange.Start OrElse Definition.選択位置 >= ExOriginalRange.End Then
-            EndMagicReplace()
+            EndMagicReplace(改行された)
             Exit Sub
         End If
 
         Dim NewText As String = OriginalRange.Text
-        ' Occurrences are rewritten only when the term's text changed. The counter is reset only
-        ' when the mode ends, so a second unchanged call ends the mode.
+        ' Occurrences are rewritten only when the term's text changed. The counter starts at 0 with
+        ' each run, so a second unchanged call in a run ends the mode.
         If Not String.Equals(NewText, Definition.RestoreOriginalText, StringComparison.Ordinal) Then
             If String.IsNullOrEmpty(NewText) Then NewText = ""
             Definition.RestoreOriginalText = NewText
@@ -250,9 +252,10 @@ Module MagicReplace
             Dim 選択開始 As Integer = SelectionStart
             Dim 選択終了 As Integer = SelectionEnd
             ' Mid is 1-based. Position 選択開始 is the character just before the 0-based start, and
-            ' 選択終了 + 1 is the character just after the end.
-            Do While Mid(Definition.Description, 選択開始, 1) Like 正規表現 OrElse
-                     Definition.objDoc.Range(選択開始 - 1, 選択開始).Font.Color = Definition.EmbKeyword
+            ' 選択終了 + 1 is the character just after the end. At the start of the text there is no
+            ' character before.
+            Do While 選択開始 > 0 AndAlso (Mid(Definition.Description, 選択開始, 1) Like 正規表現 OrElse
+                     Definition.objDoc.Range(選択開始 - 1, 選択開始).Font.Color = Definition.EmbKeyword)
                 選択開始 = 選択開始 - 1
             Loop
             Do While Mid(Definition.Description, 選択終了 + 1, 1) Like 正規表現 OrElse
@@ -284,7 +287,7 @@ Module MagicReplace
             StartPosition = 0
             EndPosition = 0
             Exit Sub
-        ElseIf FoundStart - 3 > 1 OrElse FoundStart + Len(Keyword) < Len(Description) Then
+        ElseIf FoundStart - 3 >= 1 AndAlso FoundStart + Len(Keyword) < Len(Description) Then
             Dim RefMark As String = Mid(Description, FoundStart - 3, 3)
             ' Skips hits inside a bracketed number. Searching "12" in "【0012】": the three
             ' characters before are "【00" and the three after contain "】".
@@ -299,7 +302,7 @@ Module MagicReplace
         EndPosition = StartPosition + Len(Keyword)
     End Sub
 
-    Friend Async Sub EndMagicReplace()
+    Friend Async Sub EndMagicReplace(Optional 改行された As Boolean = False)
         Dim OriginalText As String
 
         ' Does nothing while DoReplace is writing or when no run is active.
@@ -307,9 +310,9 @@ Module MagicReplace
         Definition.UndoStart()
         Definition.画面更新を停止する(True)
         Definition.BusyMagicReplace = True
-        ' Removes a paragraph mark directly before the caret, such as the line break that ended
-        ' the mode in DoReplace.
-        If Definition.objSelect.Start > 1 Then
+        ' Removes the paragraph mark directly before the caret when it is the line break that was
+        ' just typed and ended the mode in DoReplace.
+        If 改行された AndAlso Definition.objSelect.Start > 1 Then
             If Definition.objDoc.Range(Definition.objSelect.Start - 1, Definition.objSelect.Start).Text.Equals(vbCr, StringComparison.Ordinal) Then
                 Definition.objDoc.Range(Definition.objSelect.Start - 1, Definition.objSelect.Start).Text = ""
             End If

@@ -182,11 +182,15 @@ Public NotInheritable Class ThisAddIn
 
     Private Sub Thisaddinによる初期設定()
         ' ActHook is 0 when nothing is installed and 1 when it is, so a second set of hooks and
-        ' forms is never created.
+        ' forms is never created. Forms left from an earlier start are disposed as new ones replace
+        ' them.
         If ActHook = 0 Then
             objKeyhook = New KeyHook
             objMousehook = New MouseHook
             objInit = New Init
+            If ShortWindow IsNot Nothing Then ShortWindow.Dispose()
+            If LargeWindow IsNot Nothing Then LargeWindow.Dispose()
+            If MagicSelectLabel IsNot Nothing Then MagicSelectLabel.Dispose()
             ShortWindow = New Form小ウィンドウ()
             LargeWindow = New Form大ウィンドウ()
             MagicSelectLabel = New Form件数()
@@ -197,7 +201,7 @@ Public NotInheritable Class ThisAddIn
 
     Private Sub Thisaddinによる初期設定を解除する()
         ' Hooks are unhooked before their references are dropped. The forms created at setup are
-        ' kept.
+        ' kept until the next setup replaces them.
         If ActHook = 1 Then
             objKeyhook.UnHook()
             objMousehook.UnHook()

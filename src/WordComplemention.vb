@@ -405,7 +405,10 @@ Module WordComplemention
             ReplaceFuzzyOnlyColor(名称, EmbKeyword, StartPosition, EndPosition)
         End If
 
-        If EndPosition - StartPosition < 1 Then Exit Sub
+        If EndPosition - StartPosition < 1 Then
+            If TrackBack = True Then objDoc.TrackRevisions = True
+            Exit Sub
+        End If
         ' Only the last 30 characters are recoloured.
         If EndPosition - StartPosition > 30 Then
             StartPosition = EndPosition - 30
@@ -509,7 +512,7 @@ Module WordComplemention
         ' ahead is another opening bracket.
         If 開き括弧位置 <> 0 OrElse 閉じ括弧位置 <= 0 Then
 
-            If 開き括弧位置 > 閉じ括弧位置 Then Return
+            If 閉じ括弧位置 > 0 AndAlso 開き括弧位置 > 閉じ括弧位置 Then Return
 
             UndoStart()
             画面更新を停止する(True)

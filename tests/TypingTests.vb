@@ -202,18 +202,39 @@ Public Class TypingTests
         Assert.Equal(If(clickElsewhere, 0, 4), Regex.Matches(out, "shading=wdColorDarkRed").Count)
     End Sub
 
+    ' A keyword at the very start of the text is taken whole too.
+    <Fact>
+    Public Sub MagicSelectAtTheStart()
+        Dim h As New HostRun()
+        Dim out = Assist(h, Doc(h, "駆動モータ20は、ベルト30を回す。" & vbLf & Spec), "click-at=2")
+        Assert.Contains("form Form件数: 1 / 3 駆動モータ20", out)
+    End Sub
+
     ' Job 36: a double-click (or Alt+Shift+R) on a keyword frames its occurrences; an edit of it
-    ' changes every occurrence; leaving the range ends the mode and takes the frames off.
+    ' changes every occurrence; leaving the range ends the mode and takes the frames off, also by a
+    ' click at the start of a paragraph, which stays as it is. A character typed over itself leaves
+    ' the mode on, in a later run too.
     <Theory>
     <InlineData("dblclick-at=122|print", "駆動モータ20", 2)>
     <InlineData("click-at=122|key=Shift+Alt+R|print", "駆動モータ20", 2)>
     <InlineData("dblclick-at=122|key=Back|type=5|click-at=30", "駆5モータ20", 0)>
     <InlineData("dblclick-at=122|click-at=30", "駆動モータ20", 0)>
+    <InlineData("dblclick-at=122|click-at=159", "駆動モータ20", 0)>
+    <InlineData("dblclick-at=122|select=121-122|type=動|click-at=30|dblclick-at=122|select=121-122|type=動|print", "駆動モータ20", 2)>
     Public Sub MagicReplace(actions As String, term As String, frames As Integer)
         Dim h As New HostRun()
         Dim out = Assist(h, Doc(h), actions.Split("|"c))
         Assert.True(Line(out, "搬送装置1は、本体10と、" & term & "と、駆動ローラ40と、ベルト30とを備える。" & term & "は、"), out)
         Assert.Equal(frames, Regex.Matches(out.Substring(out.LastIndexOf("== documents ==")), "border=wdLineStyleSingle").Count)
+    End Sub
+
+    ' An occurrence near the start of the text, after an indent, is framed too.
+    <Fact>
+    Public Sub MagicReplaceNearTheStart()
+        Dim h As New HostRun()
+        Dim first = "　　駆動モータ20は、ベルト30を回す。"
+        Dim out = Assist(h, Doc(h, first & vbLf & Spec), "dblclick-at=" & モータ + first.Length + 1, "print")
+        Assert.Equal(3, Regex.Matches(out.Substring(out.LastIndexOf("== documents ==")), "border=wdLineStyleSingle").Count)
     End Sub
 
 End Class
