@@ -379,23 +379,23 @@ Module MagicReplace
         RunMagicReplace = False
         Definition.RestoreOriginalText = ""
         ' The refresh is skipped while any of the flags is set. Task1 and Task2 hold event1 and
-        ' event2 while they run.
+        ' event2 from their start until they finish.
         If Definition.event1 OrElse
            Definition.event2 OrElse
            Definition.event3 OrElse
            Definition.event4 OrElse
            Definition.event5 Then Return
 
+        Definition.event1 = True
         Dim Task1 As Task = Task.Run(Sub()
-                                         Definition.event1 = True
                                          Try
                                              Definition.管理パラメータを取得する(False)
                                          Catch
                                          End Try
                                          Definition.event1 = False
                                      End Sub)
+        Definition.event2 = True
         Dim Task2 As Task = Task.Run(Sub()
-                                         Definition.event2 = True
                                          Try
                                              If Not String.IsNullOrEmpty(NoRevDescriptionRange) Then
                                                  Definition.Register = Assist.キーワードリストを取得する(NoRevDescriptionRange, NoRevDescriptionRange, True, False)

@@ -788,6 +788,9 @@ Friend Class Main
             objKeyhook = New KeyHook
             objMousehook = New MouseHook
             objInit = New Init
+            If ShortWindow IsNot Nothing Then ShortWindow.Dispose()
+            If LargeWindow IsNot Nothing Then LargeWindow.Dispose()
+            If MagicSelectLabel IsNot Nothing Then MagicSelectLabel.Dispose()
             ShortWindow = New Form小ウィンドウ
             LargeWindow = New Form大ウィンドウ
             MagicSelectLabel = New Form件数
@@ -800,7 +803,7 @@ Friend Class Main
 
     Private Sub Mainによる初期設定を解除する()
         ' Only the hooks and objInit are released here. The forms created at initialisation are
-        ' dropped in 終了処理.
+        ' disposed when the next initialisation replaces them, or dropped in 終了処理.
         If ActHook = 2 Then
             objKeyhook.UnHook()
             objMousehook.UnHook()
