@@ -194,18 +194,17 @@ Partial Module Definition
 
                 End With
 
-                If bolTrackRevisions Then
-                    objDoc.TrackRevisions = True
-                End If
-
             End If
 
         Catch
 
+            Return False
+
+        Finally
+
             If bolTrackRevisions Then
                 objDoc.TrackRevisions = True
             End If
-            Return False
 
         End Try
 

@@ -150,9 +150,8 @@ Partial Module Definition
                         End If
                     End If
                 End If
-                UndoStop()
-                CursorClear()
             Catch
+            Finally
                 UndoStop()
                 CursorClear()
             End Try
