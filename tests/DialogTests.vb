@@ -1,4 +1,4 @@
-' Jobs 6 and 7: the account dialog (Calrolix) and the colour settings, run through the host as a user does.
+' The account dialog (Calrolix) and the colour settings, run through the host as a user does.
 Public Class DialogTests
 
     Private Shared Function PatentBooth(out As String) As String

@@ -1,4 +1,4 @@
-' Jobs 9, 10 and 13-29: the ribbon commands, clicked through the host on specification documents.
+' The ribbon commands, clicked through the host on specification documents.
 ' Controls of the PRO layout are clicked in a second start with the same HOME (the first start
 ' turns assist on); controls that only the admin layout shows begin behind the licence check
 ' (behind=NAME, in the tests' own start BehindTheCheck, raises their Click).

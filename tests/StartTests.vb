@@ -1,4 +1,4 @@
-' Jobs 1-5 and 8: start, open, switch and close, quit, licence status, assist on and off,
+' Start, open, switch and close, quit, licence status, assist on and off,
 ' run through the host as a user does.
 Imports System.IO
 Imports System.IO.Compression

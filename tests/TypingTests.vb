@@ -1,4 +1,4 @@
-' Jobs 11, 12 and 30-36: typing assist and mark mode, through the host's keyboard and mouse with
+' Typing assist and mark mode, through the host's keyboard and mouse with
 ' assist on. A click in the document comes first: it records the Word window (ActiveWindowHndle).
 ' The specification has no 【書類名】 lines (with them the add-in finds no specification range).
 Imports System.IO
@@ -58,7 +58,7 @@ Public Class TypingTests
         Return ""
     End Function
 
-    ' Job 30: a name gets its sign, a sign its name; several candidates open the pick list, where
+    ' A name gets its sign, a sign its name; several candidates open the pick list, where
     ' arrows and Enter choose and Escape cancels; a key typed while the list is open closes it and
     ' is replayed once.
     <Theory>
@@ -96,7 +96,7 @@ Public Class TypingTests
         Assert.True(Text(out).Contains("駆動ローラ40を回す" & typed & "。"), out)
     End Sub
 
-    ' Job 31: 【 on a new line after a heading gives the next heading; an opening bracket gets its
+    ' 【 on a new line after a heading gives the next heading; an opening bracket gets its
     ' partner; a figure description goes on with the next figure; a document name at the start.
     <Theory>
     <InlineData("click-at=18|key=Enter|type=【", "【技術分野】|【背景技術】|　|【０００１】")>
@@ -124,7 +124,7 @@ Public Class TypingTests
         Assert.True(Text(out).Contains(vbCr & "【先行技術文献】" & vbCr & "　【非特許文献】" & vbCr & "　　【非特許文献１】" & vbCr & "【図面"), out)
     End Sub
 
-    ' Job 31: outside the specification and the abstract (the sample's description, as the add-in
+    ' Outside the specification and the abstract (the sample's description, as the add-in
     ' finds no specification range in a document with 【書類名】 lines) an opening bracket typed in
     ' the middle of a line gets its own partner.
     <Fact>
@@ -134,7 +134,7 @@ Public Class TypingTests
         Assert.Contains("本体１０（図示略）と、", Text(out))
     End Sub
 
-    ' Job 32: what is typed is coloured when the paragraph ends: a name without a sign as a warning,
+    ' What is typed is coloured when the paragraph ends: a name without a sign as a warning,
     ' a name with its sign as a keyword.
     <Fact>
     Public Sub ColouringWhileTyping()
@@ -145,7 +145,7 @@ Public Class TypingTests
         Assert.Contains("color=wdColorPaleBlue", At(out, "30を支持"))
     End Sub
 
-    ' Job 33: typing in the claims checks antecedents: 前記 without a basis gets the error colour,
+    ' Typing in the claims checks antecedents: 前記 without a basis gets the error colour,
     ' with one the keyword colour; outside the claims no claim colours.
     <Theory>
     <InlineData(260, "前記ローラ", "wdColorAqua")>
@@ -164,7 +164,7 @@ Public Class TypingTests
         End If
     End Sub
 
-    ' Job 33: claim 1's subject (its tail), named again without 前記 in a claim citing it, is no error.
+    ' Claim 1's subject (its tail), named again without 前記 in a claim citing it, is no error.
     <Fact>
     Public Sub ClaimAssistSubjectOfClaim1()
         Dim h As New HostRun()
@@ -174,7 +174,7 @@ Public Class TypingTests
         Assert.Contains("color=wdColorLightYellow", At(out, "搬送装置の下部"))
     End Sub
 
-    ' Job 34: a deletion in the claims is checked when the caret leaves by an arrow (the basis of
+    ' A deletion in the claims is checked when the caret leaves by an arrow (the basis of
     ' 前記本体 deleted: error colour); copy, paste (recoloured), cut through the keyboard hook.
     <Theory>
     <InlineData(True)>
@@ -197,7 +197,7 @@ Public Class TypingTests
         Assert.True(Line(out, "搬送装置1は、本体10と、と、駆動ローラ40と、ベルト30とを備える。駆動モータ20は、"), out)
     End Sub
 
-    ' Job 11: with 前記削除 on, 前記 typed in the embodiments goes when the sentence ends; off, or in
+    ' With 前記削除 on, 前記 typed in the embodiments goes when the sentence ends; off, or in
     ' the claims, it stays.
     <Theory>
     <InlineData(True, 回す + 1, "駆動ローラ40を回す。本体は、ベルトを支持する。")>
@@ -226,7 +226,7 @@ Public Class TypingTests
         Assert.True(out.Contains("駆動ローラ40を回す。本体は、該当するベルトを支持する。"), out)
     End Sub
 
-    ' Job 12: 文連結 turned on with a selection joins its lines; while on, Enter after a sentence
+    ' 文連結 turned on with a selection joins its lines; while on, Enter after a sentence
     ' joins the sentence broken over lines.
     <Theory>
     <InlineData("select=149-171|click=文連結ボタン")>
@@ -238,7 +238,7 @@ Public Class TypingTests
         Assert.Contains("駆動モータ20は、駆動ローラ40を回す。", out)
     End Sub
 
-    ' Job 35: a click on a keyword shades its occurrences and shows the count; a click elsewhere
+    ' A click on a keyword shades its occurrences and shows the count; a click elsewhere
     ' ends it.
     <Theory>
     <InlineData(False)>
@@ -258,7 +258,7 @@ Public Class TypingTests
         Assert.Contains("form Form件数: 1 / 3 駆動モータ20", out)
     End Sub
 
-    ' Job 36: a double-click (or Alt+Shift+R) on a keyword frames its occurrences; an edit of it
+    ' A double-click (or Alt+Shift+R) on a keyword frames its occurrences; an edit of it
     ' changes every occurrence; leaving the range ends the mode and takes the frames off, also by a
     ' click at the start of a paragraph, which stays as it is. A character typed over itself leaves
     ' the mode on, in a later run too.
