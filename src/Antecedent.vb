@@ -239,19 +239,19 @@ Partial Module Antecedent
 
 
                 Dim ClaimKind As String = " "
-                Dim ClaimKind2() As String = Nothing
+                Dim ClaimKinds() As String = Nothing
                 Dim foundcount As Integer
                 For i = 1 To NumberOfClaims
                     ' Repeats of the previous tail are skipped. Starting with " " guarantees the
                     ' first tail is added.
                     If Not ClaimKind.Equals(ClaimTail(i), StringComparison.Ordinal) Then
                         ClaimKind = ClaimTail(i)
-                        ReDim Preserve ClaimKind2(foundcount)
-                        ClaimKind2(foundcount) = ClaimKind
+                        ReDim Preserve ClaimKinds(foundcount)
+                        ClaimKinds(foundcount) = ClaimKind
                         foundcount = foundcount + 1
                     End If
                 Next
-                NameofClaim = 末尾で使用されている文字のエラーを外す(NameofClaim, ClaimKind2)
+                NameofClaim = 末尾で使用されている文字のエラーを外す(NameofClaim, ClaimKinds)
 
                 Claim = 末尾エラーを検出する(Claim, ClaimTail)
 
@@ -274,7 +274,7 @@ Partial Module Antecedent
                             ReplaceFuzzyOnlyColor(Name.本体, Definition.ClaimKeyword, クレーム範囲.開始, クレーム範囲.終了)
 
                         ElseIf Name.エラー位置 > 0 Then
-                            Dim khc As Integer
+                            Dim groupIndex As Integer
 
 
                             If claimGroup Is Nothing Then
@@ -285,14 +285,14 @@ Partial Module Antecedent
                                     ' error position. With no group found, the whole claim range
                                     ' is used.
                                     If claimGroup(j).開始 < Name.エラー位置 AndAlso Name.エラー位置 < claimGroup(j).終了 Then
-                                        khc = j
+                                        groupIndex = j
                                     End If
                                 Next
 
-                                If khc = 0 Then
+                                If groupIndex = 0 Then
                                     ReplaceFuzzyOnlyColor(Name.本体, Definition.ClaimWarning, クレーム範囲.開始, クレーム範囲.終了)
                                 Else
-                                    ReplaceFuzzyOnlyColor(Name.本体, Definition.ClaimWarning, claimGroup(khc).開始, claimGroup(khc).終了)
+                                    ReplaceFuzzyOnlyColor(Name.本体, Definition.ClaimWarning, claimGroup(groupIndex).開始, claimGroup(groupIndex).終了)
                                 End If
                             End If
 
@@ -315,16 +315,16 @@ Partial Module Antecedent
                         ' A missing full stop is not coloured while the selection is within five
                         ' characters of that claim's end.
                         If Math.Abs(Claim(i).終了 - 選択位置) <= 5 Then
-                            GoTo spend
+                            GoTo afterFullStop
                         End If
                         If Claim(i).句点エラー Then
                             '最後のクレーム****で終了の場合の判定
                             If i = NumberOfClaims AndAlso InStr(Claim(NumberOfClaims).終了, Description, "【", vbTextCompare) = 0 Then
-                                GoTo spend
+                                GoTo afterFullStop
                             End If
                             objDoc.Range(Claim(i).終了 - 2, Claim(i).終了).Font.Color = Definition.ClaimError
                         End If
-spend:
+afterFullStop:
 
                         If Claim(i).末尾エラー Then
                             ReplaceFuzzyOnlyColor(ClaimTail(i), Definition.ClaimWarning, Claim(i).開始, Claim(i).終了)
@@ -398,12 +398,12 @@ spend:
     Private Sub 末尾なし文字列を作成する(ByRef クレーム() As クレーム, 末尾文字() As String)
         '末尾なしクレーム
         For i = 1 To UBound(クレーム)
-            Dim Left2 As Integer = InStr(クレーム(i).加工あり, "◆")
-            If Left2 <> 0 AndAlso Not String.IsNullOrEmpty(クレーム(i).加工あり) Then
-                If Left2 > Len(クレーム(i).加工あり) / 2 Then
-                    クレーム(i).末尾なし = Left(クレーム(i).加工あり, Left2 - 1)
+            Dim tailMarkPos As Integer = InStr(クレーム(i).加工あり, "◆")
+            If tailMarkPos <> 0 AndAlso Not String.IsNullOrEmpty(クレーム(i).加工あり) Then
+                If tailMarkPos > Len(クレーム(i).加工あり) / 2 Then
+                    クレーム(i).末尾なし = Left(クレーム(i).加工あり, tailMarkPos - 1)
                 Else
-                    クレーム(i).末尾なし = Right(クレーム(i).加工あり, Len(クレーム(i).加工あり) - (Left2 + Len(末尾文字(i))))
+                    クレーム(i).末尾なし = Right(クレーム(i).加工あり, Len(クレーム(i).加工あり) - (tailMarkPos + Len(末尾文字(i))))
                     クレーム(i).末尾なし = クレーム(i).末尾なし.Replace(末尾文字(i) & "。", "")
                 End If
 
@@ -958,21 +958,21 @@ spend:
         '請求項の数を生成
         Dim num As Integer
         ' Widening lets the count match 文字化 output even where the document uses half-width digits.
-        Dim Claim2 As String = StrConv(クレーム文字, VbStrConv.Wide)
+        Dim wideText As String = StrConv(クレーム文字, VbStrConv.Wide)
 
         Do
             num = num + 1
-        Loop While InStr(Claim2, "【請求項" & 文字化(num) & "】") <> 0
+        Loop While InStr(wideText, "【請求項" & 文字化(num) & "】") <> 0
         num = num - 1
 
-        Dim ClaimNum As String
-        ClaimNum = Replace(Claim2, "【請求項の数】", "【@@@の数】")
+        Dim maskedText As String
+        maskedText = Replace(wideText, "【請求項の数】", "【@@@の数】")
 
-        Dim Claim3 As String = Replace(ClaimNum, "【請求項", "")
+        Dim withoutHeaders As String = Replace(maskedText, "【請求項", "")
         ' Each removed "【請求項" is four characters, so diff is the number of claim headers;
         ' "【請求項の数】" is masked first so it is not counted. If headers 1, 2 and 4 exist, num is 2
         ' and diff is 3, so -1 is returned.
-        Dim diff As Double = (Len(ClaimNum) - Len(Claim3)) / 4
+        Dim diff As Double = (Len(maskedText) - Len(withoutHeaders)) / 4
         If diff = num Then
             Return num
         Else
@@ -985,15 +985,15 @@ spend:
         Dim claim(NumberOfClaims) As クレーム
 
         '請求項の内容を登録
-        Dim Claim5() As String = Split(クレーム文字, "【", , vbBinaryCompare)
+        Dim parts() As String = Split(クレーム文字, "【", , vbBinaryCompare)
 
         For i5 = 1 To NumberOfClaims
             With claim(i5)
-                .本体 = "【" & Claim5(i5)
+                .本体 = "【" & parts(i5)
                 '請求項の半角を全角に
-                .加工なし = "【" & Claim5(i5)
+                .加工なし = "【" & parts(i5)
                 '請求項の内容のコピーを請求項の数だけ作成
-                .加工あり = Trim(Right(Claim5(i5), Len(Claim5(i5)) - InStr(Claim5(i5), "】", vbBinaryCompare)))
+                .加工あり = Trim(Right(parts(i5), Len(parts(i5)) - InStr(parts(i5), "】", vbBinaryCompare)))
                 .加工あり = StrConv(.加工あり, VbStrConv.Wide)
 
                 '正規表現で記載の前から前記に置換
@@ -1188,7 +1188,7 @@ ErrTag1:
 
         ' A claim citing two or more claims is multiple dependent. A multiple dependent claim
         ' citing another one is marked multi-multi.
-        Dim claimSize(NumberOfClaims) As Boolean
+        Dim isMultiple(NumberOfClaims) As Boolean
         For Claim = 1 To NumberOfClaims
             Dim sum As Integer = 0
             For i2 = 1 To NumberOfClaims
@@ -1197,14 +1197,14 @@ ErrTag1:
                 End If
             Next
             If sum >= 2 Then
-                claimSize(Claim) = True
+                isMultiple(Claim) = True
             End If
         Next
 
         For Claim = 1 To NumberOfClaims
-            If claimSize(Claim) Then
+            If isMultiple(Claim) Then
                 For i = 1 To NumberOfClaims
-                    If ClaimMaps(Claim, i) AndAlso claimSize(i) Then
+                    If ClaimMaps(Claim, i) AndAlso isMultiple(i) Then
                         マルチマルチ(Claim) = True
                         マルチマルチあり = True
                     End If
@@ -1276,24 +1276,24 @@ ErrTag1:
     ''' </summary>
     Friend Sub 末尾に使用される文字を特定して末尾識別符号と末尾をセットする(ByRef 末尾文字 As String, ByRef クレーム文字 As String, 末尾を特定する文字 As String)
 
-        Dim wk1 As Integer = InStr(末尾文字, 末尾を特定する文字, vbBinaryCompare)
+        Dim markerPos As Integer = InStr(末尾文字, 末尾を特定する文字, vbBinaryCompare)
         Dim LenEndStr As Integer = Len(末尾を特定する文字)
         Dim front, rear As String
 
 
-        If wk1 > 0 Then
+        If markerPos > 0 Then
 
-            末尾文字 = Right(クレーム文字, Len(クレーム文字) - (wk1 + LenEndStr) + 1)
+            末尾文字 = Right(クレーム文字, Len(クレーム文字) - (markerPos + LenEndStr) + 1)
 
-            Dim wk As Integer
+            Dim scanStart As Integer
 
             If 末尾文字 Like "*[るむただういな、" & vbCr & "]*" Then
 
-                wk = InStrRev(末尾文字, "。", , vbBinaryCompare)
-                If wk = 0 Then
-                    wk = Len(末尾文字)
+                scanStart = InStrRev(末尾文字, "。", , vbBinaryCompare)
+                If scanStart = 0 Then
+                    scanStart = Len(末尾文字)
                 End If
-                For j = wk To 1 Step -1
+                For j = scanStart To 1 Step -1
                     If Mid(末尾文字, j, 1) Like "[るむただういな、" & vbCr & "]" Then
                         末尾文字 = Mid(末尾文字, j + 1, Len(末尾文字) - j)
                         Exit For
@@ -1305,18 +1305,18 @@ ErrTag1:
 
             ' When the marker lies in the first half and the tail appears there, ◆ goes right
             ' after that tail. Otherwise it goes before the last occurrence of the tail.
-            If wk1 < CInt(Len(クレーム文字) / 2) AndAlso Left(クレーム文字, CInt(Len(クレーム文字) / 2)).Contains(末尾文字) Then
+            If markerPos < CInt(Len(クレーム文字) / 2) AndAlso Left(クレーム文字, CInt(Len(クレーム文字) / 2)).Contains(末尾文字) Then
 
 
-                front = Left(クレーム文字, wk1 + LenEndStr - 1 + Len(末尾文字))
-                rear = Right(クレーム文字, Len(クレーム文字) - (wk1 + LenEndStr) + 1 - Len(末尾文字))
+                front = Left(クレーム文字, markerPos + LenEndStr - 1 + Len(末尾文字))
+                rear = Right(クレーム文字, Len(クレーム文字) - (markerPos + LenEndStr) + 1 - Len(末尾文字))
                 クレーム文字 = front & "◆" & rear
             Else
                 '2回目以降の末尾を探す
-                Dim wk2 As Integer = InStrRev(クレーム文字, 末尾文字, , vbBinaryCompare)
-                If wk2 > 0 Then
+                Dim lastTailPos As Integer = InStrRev(クレーム文字, 末尾文字, , vbBinaryCompare)
+                If lastTailPos > 0 Then
 
-                    クレーム文字 = Left(クレーム文字, wk2 - 1) & "◆" & Right(クレーム文字, Len(クレーム文字) - wk2 + 1)
+                    クレーム文字 = Left(クレーム文字, lastTailPos - 1) & "◆" & Right(クレーム文字, Len(クレーム文字) - lastTailPos + 1)
                 End If
             End If
         Else
@@ -1381,7 +1381,7 @@ ErrTag1:
 
 
                 For s = i To NumberOfClaims - 1
-                    Dim searchallcnt As Integer = 0
+                    Dim removedCount As Integer = 0
                     ' The list is doubled: the second half repeats each existing chain with claim
                     ' s + 1 appended.
                     ReDim Preserve result(cntExClaim + num * 2)
@@ -1401,7 +1401,7 @@ ErrTag1:
                                         result(m + cntExClaim) = result(m + 1 + cntExClaim)
                                     Next
                                     j = j - 1
-                                    searchallcnt = searchallcnt + 1
+                                    removedCount = removedCount + 1
                                 End If
                             Next
                         End If
@@ -1409,7 +1409,7 @@ ErrTag1:
 
                     ' num becomes the number of chains that survived this step, which is the base
                     ' for the next doubling.
-                    num = j - 1 - searchallcnt
+                    num = j - 1 - removedCount
                 Next
 
 
@@ -1700,15 +1700,15 @@ ErrTag1:
 
         Dim Howmany As Integer
         Dim DocTemp As String = 全体の文書
-        Dim cntStr As Integer
+        Dim foundPos As Integer
 
         Do While Len(DocTemp) > 0
 
-            cntStr = InStr(DocTemp, 含まれる文字, vbBinaryCompare)
-            If cntStr = 0 Then
+            foundPos = InStr(DocTemp, 含まれる文字, vbBinaryCompare)
+            If foundPos = 0 Then
                 Exit Do
             End If
-            DocTemp = Mid(DocTemp, cntStr + 1, Len(DocTemp) - cntStr)
+            DocTemp = Mid(DocTemp, foundPos + 1, Len(DocTemp) - foundPos)
             Howmany = Howmany + 1
 
         Loop
@@ -1731,9 +1731,7 @@ ErrTag1:
             If InStr(1, vbCr & "てにをとただではがぐらびするなたういくつむやへも記該、。　】■", Mid(obj, PositionStart, 1), vbBinaryCompare) > 0 Then
 
 
-                Dim cp1 As Boolean = Mid(obj, PositionStart, 1) = "■"
-                Dim cp2 As String = Mid(obj, PositionStart, PositionEnd - PositionStart)
-                If cp1 And 文字が含まれる個数(cp2, "■") Mod 2 = 0 Then
+                If Mid(obj, PositionStart, 1) = "■" And 文字が含まれる個数(Mid(obj, PositionStart, PositionEnd - PositionStart), "■") Mod 2 = 0 Then
                     '最初の四角がある＋手前にある四角の数がゼロか偶数のとき四角を延ばすことになる
                     PositionStart = PositionStart - 1
                 End If
@@ -1798,8 +1796,8 @@ ErrTag1:
         '前記などを付与してないキーワードを捉える
 
 
-        Dim objects As String
-        Dim flagq As Boolean
+        Dim headWord As String
+        Dim firstOccurrence As Boolean
 
         Dim claimpos As Integer
         Dim QueueKey, QueueTemp As String
@@ -1811,10 +1809,10 @@ ErrTag1:
         For n = 0 To UBound(名称)
 
             With 名称(n)
-                objects = のの左の文字(.本体)
+                headWord = のの左の文字(.本体)
 
                 For i = 1 To UBound(展開クレーム)
-                    flagq = True
+                    firstOccurrence = True
                     QueueTemp = ""
                     For cntQueue = 1 To Len(展開クレーム(i).引用関係)
                         tempClaimNum = Asc(Mid(展開クレーム(i).引用関係, cntQueue, 1)) - 49 + 1
@@ -1834,19 +1832,18 @@ ErrTag1:
                                 Exit Do
                             End If
 
-                            If flagq Then
+                            If firstOccurrence Then
                                 If Not String.IsNullOrEmpty(.検索用) Then
-                                    Dim PosTemp As Integer = InStr(1, QueueTemp, .検索用, vbBinaryCompare)
-                                    Dim TempLeft As String = Left(QueueTemp, PosTemp)
+                                    Dim TempLeft As String = Left(QueueTemp, InStr(1, QueueTemp, .検索用, vbBinaryCompare))
 
                                     QueueFinalPos = 0
                                     If Not .辞書に登録された名称 Then
-                                        QueueFinalPos = InStr(TempLeft, objects, vbBinaryCompare)
+                                        QueueFinalPos = InStr(TempLeft, headWord, vbBinaryCompare)
                                     End If
 
                                     If QueueFinalPos > 0 Then
-                                        If Not サ変名詞なのか(QueueFinalPos, TempLeft, objects) AndAlso Not 漢字カナとくっついているのか(QueueFinalPos, TempLeft, objects) Then
-                                            flagq = False
+                                        If Not サ変名詞なのか(QueueFinalPos, TempLeft, headWord) AndAlso Not 漢字カナとくっついているのか(QueueFinalPos, TempLeft, headWord) Then
+                                            firstOccurrence = False
 
                                         End If
                                     End If
@@ -1855,7 +1852,7 @@ ErrTag1:
 
                             End If
 
-                            If flagq Then
+                            If firstOccurrence Then
 
                                 Dim wrd_front As Boolean = のの前文字あるか(claimpos, QueueKey, .本体)
                                 Dim wrd_simple As Boolean = 前文字あるか(claimpos, QueueKey, .本体)
@@ -1884,7 +1881,7 @@ ErrTag1:
                                         End If
                                     End If
                                 End If
-                                flagq = False
+                                firstOccurrence = False
                             Else
                                 If String.IsNullOrEmpty(.エラー種別) AndAlso Not Mid(QueueKey, claimpos - 2, 2).Equals("前記", StringComparison.Ordinal) Then
                                     '複数あってもとりあえず追加した前記のエラーは含まない
@@ -1945,8 +1942,7 @@ ErrTag1:
         Key = Left(objClaim, _pos)
         _pos = クレーム開始位置 + Len(Key.Replace("■", "")) - 1
 
-        _pos = revmap(_pos)
-        Return _pos
+        Return revmap(_pos)
     End Function
 
     ''' <summary>
@@ -1990,9 +1986,7 @@ ErrTag1:
 
     Private Function のの前文字あるか(CurrentPos As Integer, obj As String, Keyword As String) As Boolean
 
-        Dim wrd As String = のの左の文字(Keyword)
-
-        Return 前文字あるか(CurrentPos, obj, wrd)
+        Return 前文字あるか(CurrentPos, obj, のの左の文字(Keyword))
 
     End Function
 
