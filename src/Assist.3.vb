@@ -136,7 +136,7 @@ Partial Module Assist
             Exit Sub
         End If
         ' Runs only while the stored active window has keyboard focus.
-        If CType(ActiveWindowHndle, IntPtr) <> NativeMethods.GetFocus() Then
+        If ActiveWindowHndle <> NativeMethods.GetFocus() Then
             Exit Sub
         End If
 
@@ -270,29 +270,29 @@ Partial Module Assist
                         End If
                         ' Mid is 1-based, so 開始位置 + 1 reads the four characters from the 0-based
                         ' document position.
-                        Dim GetPositon As String = Mid(Description, 開始位置 + 1, 4)
-                        Dim ressaku_null_str As String = GetPositon
+                        Dim 元の文字列 As String = Mid(Description, 開始位置 + 1, 4)
+                        Dim 調整後の文字列 As String = 元の文字列
                         ' Figure captions get two leading spaces and other lines get one. Lines
                         ' containing a period are left unchanged.
                         If (TopLetter.Contains("【図")) Then
                             If 自動半角 Then
-                                ressaku_null_str = "  " & LTrim(ressaku_null_str)
+                                調整後の文字列 = "  " & LTrim(調整後の文字列)
                             Else
-                                ressaku_null_str = "　　" & LTrim(ressaku_null_str)
+                                調整後の文字列 = "　　" & LTrim(調整後の文字列)
                             End If
                         Else
                             If Regex.IsMatch(TopLetter, "[.．]") = False Then
                                 If 自動半角 Then
-                                    ressaku_null_str = " " & LTrim(ressaku_null_str)
+                                    調整後の文字列 = " " & LTrim(調整後の文字列)
                                 Else
-                                    ressaku_null_str = "　" & LTrim(ressaku_null_str)
+                                    調整後の文字列 = "　" & LTrim(調整後の文字列)
                                 End If
                             End If
                         End If
                         ' The range is only rewritten when the indent actually differs, so
                         ' unchanged lines produce no edit.
-                        If ressaku_null_str.Equals(GetPositon) = False Then
-                            objDoc.Range(開始位置, 開始位置 + 4).Text = ressaku_null_str
+                        If 調整後の文字列.Equals(元の文字列) = False Then
+                            objDoc.Range(開始位置, 開始位置 + 4).Text = 調整後の文字列
                         End If
                     Catch
                     End Try

@@ -18,7 +18,7 @@ Partial Module Assist
             Dim 文 As Word.Range
             ' The trailing paragraph mark is excluded, so the rewrite never removes the paragraph
             ' break.
-            If Right(objRng.Text, 1) = Chr(13) Then
+            If Right(objRng.Text, 1) = vbCr Then
                 文 = Definition.objDoc.Range(objRng.Start, objRng.End - 1)
             Else
                 文 = Definition.objDoc.Range(objRng.Start, objRng.End)
@@ -42,11 +42,11 @@ Partial Module Assist
             If Not String.IsNullOrEmpty(txt) Then
                 If My.Computer.Keyboard.AltKeyDown Then
 
-                    Dim str01 As String = txt
+                    Dim 末尾文字 As String = txt
                     If txt.Contains("記載の") Then
-                        末尾に使用される文字を特定して末尾識別符号と末尾をセットする(str01, txt, "記載の")
+                        末尾に使用される文字を特定して末尾識別符号と末尾をセットする(末尾文字, txt, "記載の")
                     Else
-                        末尾に使用される文字を特定して末尾識別符号と末尾をセットする(str01, txt, "ことを特徴とする")
+                        末尾に使用される文字を特定して末尾識別符号と末尾をセットする(末尾文字, txt, "ことを特徴とする")
                     End If ''strEndingMaterialとstrEnding "ことを特徴とする"をセットする
 
                     Dim strAntecedent As String = ""
@@ -60,21 +60,21 @@ Partial Module Assist
 
                         '↓カーソル位置までの文字列をstrにセット
                         Dim str As String = objSelect.Text
-                        Dim intLenA2 As Integer
+                        Dim 請求項の位置 As Integer
                         If Not String.IsNullOrEmpty(str) Then
-                            intLenA2 = InStrRev(str, "【請求項", -1, CompareMethod.Text)
+                            請求項の位置 = InStrRev(str, "【請求項", -1, CompareMethod.Text)
                         End If
-                        If intLenA2 > 0 Then
+                        If 請求項の位置 > 0 Then
                             Dim sNo As String = ""
-                            Dim Exittry As Boolean = False
-                            ' intLenA2 + 3 is the position of "項". Digits are collected from there
+                            Dim 数字が始まった As Boolean = False
+                            ' 請求項の位置 + 3 is the position of "項". Digits are collected from there
                             ' until the first non-digit that follows them.
-                            For i2 As Integer = intLenA2 + 3 To Len(str)
+                            For i2 As Integer = 請求項の位置 + 3 To Len(str)
                                 Dim s As String = Mid(str, i2, 1)
                                 If s Like "[０-９0-9]" Then
                                     sNo &= s
-                                    Exittry = True
-                                ElseIf Exittry Then
+                                    数字が始まった = True
+                                ElseIf 数字が始まった Then
                                     Exit For
                                 End If
                             Next
@@ -84,11 +84,11 @@ Partial Module Assist
                                 ' The range is widened back to the start of the line above, so the
                                 ' 【請求項N】 heading is replaced together with the claim text.
                                 objRng = Definition.objDoc.Range(objSelect.Start, objRng.End)
-                                Dim Itte As String = If(実用新案である(), "考案", "発明")
+                                Dim 発明または考案 As String = If(実用新案である(), "考案", "発明")
                                 If Definition.自動全角 Then
-                                    strAntecedent = String.Concat("　請求項", StrConv(CStr(ClaimNo), vbWide), "に係る", str01, "は、")
+                                    strAntecedent = String.Concat("　請求項", StrConv(CStr(ClaimNo), vbWide), "に係る", 末尾文字, "は、")
                                 Else
-                                    strAntecedent = String.Concat("　請求項", CStr(ClaimNo), "に係る", str01, "は、")
+                                    strAntecedent = String.Concat("　請求項", CStr(ClaimNo), "に係る", 末尾文字, "は、")
                                 End If
                                 Dim i_1 As Integer = InStr(1, txt, "請求項", CompareMethod.Text)
                                 If i_1 > 0 Then
@@ -98,7 +98,7 @@ Partial Module Assist
                                     Dim i_2 As Integer = InStr(i_1, txt, "記載", CompareMethod.Text) + 1
                                     If i_2 > i_1 Then
                                         Dim strClaimRef As String = Mid(txt, i_1, i_2 - i_1 + 1)
-                                        strAntecedent &= String.Concat(strClaimRef, "の", Itte, "においてさらに、")
+                                        strAntecedent &= String.Concat(strClaimRef, "の", 発明または考案, "においてさらに、")
                                     End If
                                 End If
                             End If
@@ -106,8 +106,8 @@ Partial Module Assist
                         Definition.objDoc.Range(sS, sE).Select()
                     End If ''↑カーソル位置までの文字列を取得してアンテセデント部分をセット
 
-                    If String.IsNullOrEmpty(strAntecedent) AndAlso Not String.IsNullOrEmpty(str01) Then
-                        strAntecedent = String.Concat("　", str01, "は、")
+                    If String.IsNullOrEmpty(strAntecedent) AndAlso Not String.IsNullOrEmpty(末尾文字) Then
+                        strAntecedent = String.Concat("　", 末尾文字, "は、")
                     End If ''取得されていない場合は先頭部分と末尾部分をセットする
 
                     Dim strAndEnder As String = "と、" & vbCr
@@ -233,7 +233,7 @@ Partial Module Assist
                             Next
                         End If
 
-                        If txt.Contains(String.Concat(str01, "。")) Then txt = txt.Replace(String.Concat(str01, "。"), "")
+                        If txt.Contains(String.Concat(末尾文字, "。")) Then txt = txt.Replace(String.Concat(末尾文字, "。"), "")
 
                         txt = txt.Replace(vbCr, "")
                         txt = txt.Replace(" ", "")

@@ -84,7 +84,6 @@ Partial Module Assist
     If List Is Nothing Then Exit Sub
 
     Dim 対象文章 As String = Mid(Description, 開始, 終了 - 開始 + 1)
-    Dim objDoc As Word.Document = Definition.objDoc
 
     For i = UBound(List) To 0 Step -1
       ' Names ending in a Latin or Greek letter are skipped here. 英字の色を戻す colors them after
@@ -181,7 +180,6 @@ Partial Module Assist
     'エラーが発生しても動作を継続
     Try
       Dim 対象文章 As String = Mid(Description, 開始, 終了 - 開始 + 1)
-      Dim objDoc As Word.Document = Definition.objDoc
 
       'ほぼ0で実行するが、一応全ての「配列」についての処理
       For i = UBound(List) - MultiID + 1 To 1 Step -1 * マルチ数

@@ -36,7 +36,7 @@ Partial Module Assist
 
                 ' Spaces (widened so half-width ones match too), line breaks, を, commas and the
                 ' full stop all become the "、" boundary element, which later rules test for.
-                If (StrConv(ARY(JJ), vbWide) = "　") OrElse (ARY(JJ) = Chr(13)) OrElse (ARY(JJ) Like "[を，,。]") Then
+                If (StrConv(ARY(JJ), vbWide) = "　") OrElse (ARY(JJ) = vbCr) OrElse (ARY(JJ) Like "[を，,。]") Then
                     ARY(JJ) = "、"
                 Else
                     If (ARY(JJ) Like "[（）＜＞『』「」［］)(<>]") Then
@@ -203,7 +203,7 @@ Partial Module Assist
                     ' The exception is when the first element ends in a listed particle, mark or
                     ' alphanumeric, an excluded X の, or うち.
                     If ((ARY(JJ - 1) Like "*[一-鶴]*") AndAlso
-                        (Right(ARY(JJ - 1), 1) Like "[" & Chr(13) & "てにをとただではがぐらびするなたういくつむやへも記該、。　】■Ａ-Ｚａ-ｚA-Za-zΑ-Ωα-ω０-９0-9]" = False) AndAlso
+                        (Right(ARY(JJ - 1), 1) Like "[" & vbCr & "てにをとただではがぐらびするなたういくつむやへも記該、。　】■Ａ-Ｚａ-ｚA-Za-zΑ-Ωα-ω０-９0-9]" = False) AndAlso
                         (Not (Right(ARY(JJ - 1), 2) Like "[時間中内状外側方部本材そこあめ上下]の")) AndAlso
                         (Not (Right(ARY(JJ - 1), 2).Equals("うち", StringComparison.Ordinal))) AndAlso
                         (Not (Left(ARY(JJ), 1) Like "[及又第]")) AndAlso

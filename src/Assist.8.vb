@@ -10,7 +10,7 @@ Partial Module Assist
 
         ' Assist only runs while the Word document window holds keyboard focus; otherwise the call
         ' is ignored.
-        If CType(ActiveWindowHndle, IntPtr) <> NativeMethods.GetFocus() Then Return
+        If ActiveWindowHndle <> NativeMethods.GetFocus() Then Return
         BusyNav = False
         objSelect = objDoc.ActiveWindow.Selection
         選択位置 = objSelect.End

@@ -46,45 +46,45 @@ Partial Friend Module Assist
         End With
     End Function
     Friend Function GetNoRevDescriptionRng(開始 As Integer, 終了 As Integer) As String
-        Dim tmp As Boolean = False
+        Dim 表示フラグ As Boolean = False
         Try
             With objDoc
-                tmp = .ShowRevisions
-                If tmp Then .ShowRevisions = False
-                Dim xxx As String = 改行を整える(.Range(開始, 終了).Text)
-                If tmp Then .ShowRevisions = True
-                Return If(String.IsNullOrEmpty(xxx), "", xxx)
+                表示フラグ = .ShowRevisions
+                If 表示フラグ Then .ShowRevisions = False
+                Dim 整えた文字列 As String = 改行を整える(.Range(開始, 終了).Text)
+                If 表示フラグ Then .ShowRevisions = True
+                Return If(String.IsNullOrEmpty(整えた文字列), "", 整えた文字列)
             End With
         Catch
-            If tmp Then objDoc.ShowRevisions = True
+            If 表示フラグ Then objDoc.ShowRevisions = True
             Return ""
         End Try
     End Function
     Friend Function GetNoRevDescription() As String
-        Dim tmp As Boolean = False
+        Dim 表示フラグ As Boolean = False
         Try
-            tmp = objDoc.ShowRevisions
-            If tmp Then objDoc.ShowRevisions = False
-            Dim xxx As String = 改行を整える(objDoc.StoryRanges(WdStoryType.wdMainTextStory).Text)
-            If tmp Then objDoc.ShowRevisions = True
-            Return If(String.IsNullOrEmpty(xxx), NoRevDescription, xxx)
+            表示フラグ = objDoc.ShowRevisions
+            If 表示フラグ Then objDoc.ShowRevisions = False
+            Dim 整えた文字列 As String = 改行を整える(objDoc.StoryRanges(WdStoryType.wdMainTextStory).Text)
+            If 表示フラグ Then objDoc.ShowRevisions = True
+            Return If(String.IsNullOrEmpty(整えた文字列), NoRevDescription, 整えた文字列)
         Catch
-            If tmp Then objDoc.ShowRevisions = True
+            If 表示フラグ Then objDoc.ShowRevisions = True
             Return NoRevDescription
         End Try
     End Function
     Friend Function GetNoRevDescRng(開始 As Integer, 終了 As Integer) As String
         Try
-            Dim xxx As String = 改行を整える(objDoc.Range(開始, 終了).Text)
-            Return If(String.IsNullOrEmpty(xxx), "", xxx)
+            Dim 整えた文字列 As String = 改行を整える(objDoc.Range(開始, 終了).Text)
+            Return If(String.IsNullOrEmpty(整えた文字列), "", 整えた文字列)
         Catch
             Return ""
         End Try
     End Function
     Friend Function GetNoRevDesc() As String
         Try
-            Dim xxx As String = 改行を整える(objDoc.Range.Text)
-            Return If(String.IsNullOrEmpty(xxx), NoRevDescription, xxx)
+            Dim 整えた文字列 As String = 改行を整える(objDoc.Range.Text)
+            Return If(String.IsNullOrEmpty(整えた文字列), NoRevDescription, 整えた文字列)
         Catch
             Return NoRevDescription
         End Try
@@ -179,8 +179,8 @@ Partial Friend Module Assist
                                     End If
                                 Next
                             Next
-                            For Each eee In List
-                                Call ReplaceFuzzyOnlyColor(eee.名称, WdColor.wdColorAutomatic, 明細書範囲.開始, 明細書範囲.終了)
+                            For Each item In List
+                                Call ReplaceFuzzyOnlyColor(item.名称, WdColor.wdColorAutomatic, 明細書範囲.開始, 明細書範囲.終了)
                             Next
                             Call PaintColor(明細書範囲.開始, 明細書範囲.終了, List, True)
                         End If
@@ -202,77 +202,73 @@ Partial Friend Module Assist
                 Select Case str
                     Case "【書類名】明細書（特許）"
                         str = str.Replace("（特許）", "")
-                        str += ChrW(&HD) & "【発明の名称】"
+                        str += vbCr & "【発明の名称】"
                     Case "【書類名】明細書（実用新案）"
                         str = str.Replace("（実用新案）", "")
-                        str += ChrW(&HD) & "【考案の名称】"
+                        str += vbCr & "【考案の名称】"
                     Case "【書類名】請求の範囲"
-                        str += ChrW(&HD) & "【請求項１】" & ChrW(&HD) & ChrW(&H3000)
+                        str += vbCr & "【請求項１】" & vbCr & ChrW(&H3000)
                     Case "【書類名】特許請求の範囲"
-                        str += ChrW(&HD) & "【請求項１】" & ChrW(&HD) & ChrW(&H3000)
+                        str += vbCr & "【請求項１】" & vbCr & ChrW(&H3000)
                     Case "【書類名】実用新案登録請求の範囲"
-                        str += ChrW(&HD) & "【請求項１】" & ChrW(&HD) & ChrW(&H3000)
+                        str += vbCr & "【請求項１】" & vbCr & ChrW(&H3000)
                 End Select
                 Call 文中に文字を挿入する(0, 1, str)
             ElseIf 選択位置 = 4 AndAlso objDoc.Range(0, 3).Text.Equals("明細書", StringComparison.Ordinal) Then
-                Dim str As String = "【書類名】明細書" & ChrW(&HD) & "【発明の名称】" & ChrW(&H3000)
-                Call 文中に文字を挿入する(0, 3, str)
+                Call 文中に文字を挿入する(0, 3, "【書類名】明細書" & vbCr & "【発明の名称】" & ChrW(&H3000))
             ElseIf 選択位置 = 4 AndAlso objDoc.Range(0, 3).Text.Equals("特許願", StringComparison.Ordinal) Then
                 BusyComp = True
-                objDoc.Range(0, 3).Text = "【書類名】特許願" & ChrW(&HD)
+                objDoc.Range(0, 3).Text = "【書類名】特許願" & vbCr
                 objSelect.MoveDown(WdUnits.wdLine, 1, WdMovementType.wdMove)
                 BusyComp = False
 
             ElseIf 選択位置 = 8 AndAlso objDoc.Range(0, 7).Text.Equals("実用新案登録願", StringComparison.Ordinal) Then
                 BusyComp = True
-                objDoc.Range(0, 7).Text = "【書類名】実用新案登録願" & ChrW(&HD)
+                objDoc.Range(0, 7).Text = "【書類名】実用新案登録願" & vbCr
                 objSelect.MoveDown(WdUnits.wdLine, 1, WdMovementType.wdMove)
                 BusyComp = False
 
             ElseIf 選択位置 = 6 AndAlso objDoc.Range(0, 5).Text.Equals("請求の範囲", StringComparison.Ordinal) Then
-                Dim str As String = "【書類名】請求の範囲" & ChrW(&HD) & "【請求項１】" & ChrW(&HD) & ChrW(&H3000)
-                Call 文中に文字を挿入する(0, 5, str)
+                Call 文中に文字を挿入する(0, 5, "【書類名】請求の範囲" & vbCr & "【請求項１】" & vbCr & ChrW(&H3000))
 
             ElseIf 選択位置 = 8 AndAlso objDoc.Range(0, 7).Text.Equals("特許請求の範囲", StringComparison.Ordinal) Then
-                Dim str As String = "【書類名】特許請求の範囲" & ChrW(&HD) & "【請求項１】" & ChrW(&HD) & ChrW(&H3000)
-                Call 文中に文字を挿入する(0, 7, str)
+                Call 文中に文字を挿入する(0, 7, "【書類名】特許請求の範囲" & vbCr & "【請求項１】" & vbCr & ChrW(&H3000))
 
             ElseIf 選択位置 = 12 AndAlso objDoc.Range(0, 11).Text.Equals("実用新案登録請求の範囲", StringComparison.Ordinal) Then
-                Dim str As String = "【書類名】実用新案登録請求の範囲" & ChrW(&HD) & "【請求項１】" & ChrW(&HD) & ChrW(&H3000)
-                Call 文中に文字を挿入する(0, 11, str)
+                Call 文中に文字を挿入する(0, 11, "【書類名】実用新案登録請求の範囲" & vbCr & "【請求項１】" & vbCr & ChrW(&H3000))
             End If
         Catch
         End Try
     End Sub
     Private Sub 文中に書類名をセットする(RightEnd As String)
         Try
-            If Right(RightEnd, 4).Equals(ChrW(&HD) & "明細書", StringComparison.Ordinal) _
-            OrElse Right(RightEnd, 4).Equals("明細書" & ChrW(&HD), StringComparison.Ordinal) Then
+            If Right(RightEnd, 4).Equals(vbCr & "明細書", StringComparison.Ordinal) _
+            OrElse Right(RightEnd, 4).Equals("明細書" & vbCr, StringComparison.Ordinal) Then
                 Dim c As Integer = InStrRev(Description, "明", objSelect.End) - 1
                 If 実用新案である() Then
                     Call 文中の先頭から文字を挿入する(c, "")
                 Else
                     Call 文中の先頭から文字を挿入する(c, "")
                 End If
-            ElseIf Right(RightEnd, 4).Equals(ChrW(&HD) & "特許願", StringComparison.Ordinal) OrElse Right(RightEnd, 4).Equals("特許願" & ChrW(&HD), StringComparison.Ordinal) Then
+            ElseIf Right(RightEnd, 4).Equals(vbCr & "特許願", StringComparison.Ordinal) OrElse Right(RightEnd, 4).Equals("特許願" & vbCr, StringComparison.Ordinal) Then
                 Dim c As Integer = InStrRev(Description, "特", objSelect.End) - 1
-                Call 文中の先頭から文字を挿入する(c, "【書類名】特許願" & ChrW(&HD))
-            ElseIf Len(RightEnd) >= 8 AndAlso (Right(RightEnd, 8).Equals(ChrW(&HD) & "実用新案登録願", StringComparison.Ordinal) _
-            OrElse Right(RightEnd, 8).Equals("実用新案登録願" & ChrW(&HD), StringComparison.Ordinal)) Then
+                Call 文中の先頭から文字を挿入する(c, "【書類名】特許願" & vbCr)
+            ElseIf Len(RightEnd) >= 8 AndAlso (Right(RightEnd, 8).Equals(vbCr & "実用新案登録願", StringComparison.Ordinal) _
+            OrElse Right(RightEnd, 8).Equals("実用新案登録願" & vbCr, StringComparison.Ordinal)) Then
                 Dim c As Integer = InStrRev(Description, "実", objSelect.End) - 1
-                Call 文中の先頭から文字を挿入する(c, "【書類名】実用新案登録願" & ChrW(&HD))
-            ElseIf Len(RightEnd) >= 12 AndAlso (Right(RightEnd, 12).Equals(ChrW(&HD) & "実用新案登録請求の範囲", StringComparison.Ordinal) _
-           OrElse Right(RightEnd, 12).Equals("実用新案登録請求の範囲" & ChrW(&HD), StringComparison.Ordinal)) Then
+                Call 文中の先頭から文字を挿入する(c, "【書類名】実用新案登録願" & vbCr)
+            ElseIf Len(RightEnd) >= 12 AndAlso (Right(RightEnd, 12).Equals(vbCr & "実用新案登録請求の範囲", StringComparison.Ordinal) _
+           OrElse Right(RightEnd, 12).Equals("実用新案登録請求の範囲" & vbCr, StringComparison.Ordinal)) Then
                 Dim c As Integer = InStrRev(Description, "実", objSelect.End) - 1
-                Call 文中の先頭から文字を挿入する(c, "【書類名】実用新案登録請求の範囲" & ChrW(&HD) & "【請求項１】" & ChrW(&HD) & ChrW(&H3000))
-            ElseIf Len(RightEnd) >= 8 AndAlso (Right(RightEnd, 8).Equals(ChrW(&HD) & "特許請求の範囲", StringComparison.Ordinal) _
-           OrElse Right(RightEnd, 8).Equals("特許請求の範囲" & ChrW(&HD), StringComparison.Ordinal)) Then
+                Call 文中の先頭から文字を挿入する(c, "【書類名】実用新案登録請求の範囲" & vbCr & "【請求項１】" & vbCr & ChrW(&H3000))
+            ElseIf Len(RightEnd) >= 8 AndAlso (Right(RightEnd, 8).Equals(vbCr & "特許請求の範囲", StringComparison.Ordinal) _
+           OrElse Right(RightEnd, 8).Equals("特許請求の範囲" & vbCr, StringComparison.Ordinal)) Then
                 Dim c As Integer = InStrRev(Description, "特", objSelect.End) - 1
-                Call 文中の先頭から文字を挿入する(c, "【書類名】特許請求の範囲" & ChrW(&HD) & "【請求項１】" & ChrW(&HD) & ChrW(&H3000))
-            ElseIf Right(RightEnd, 6).Equals(ChrW(&HD) & "請求の範囲", StringComparison.Ordinal) OrElse Right(RightEnd, 6).Equals("請求の範囲" & ChrW(&HD), StringComparison.Ordinal) Then
+                Call 文中の先頭から文字を挿入する(c, "【書類名】特許請求の範囲" & vbCr & "【請求項１】" & vbCr & ChrW(&H3000))
+            ElseIf Right(RightEnd, 6).Equals(vbCr & "請求の範囲", StringComparison.Ordinal) OrElse Right(RightEnd, 6).Equals("請求の範囲" & vbCr, StringComparison.Ordinal) Then
                 Dim c As Integer = InStrRev(Description, "請", objSelect.End) - 1
-                Call 文中の先頭から文字を挿入する(c, "【書類名】請求の範囲" & ChrW(&HD) & "【請求項１】" & ChrW(&HD) & ChrW(&H3000))
-            ElseIf Right(RightEnd, 4).Equals(ChrW(&HD) & "要約書", StringComparison.Ordinal) OrElse Right(RightEnd, 4).Equals("要約書" & ChrW(&HD), StringComparison.Ordinal) Then
+                Call 文中の先頭から文字を挿入する(c, "【書類名】請求の範囲" & vbCr & "【請求項１】" & vbCr & ChrW(&H3000))
+            ElseIf Right(RightEnd, 4).Equals(vbCr & "要約書", StringComparison.Ordinal) OrElse Right(RightEnd, 4).Equals("要約書" & vbCr, StringComparison.Ordinal) Then
                 Dim i As Integer = InStrRev(Description, "要", objSelect.End) - 1
                 If Description.Contains("特許請求の範囲") OrElse Description.Contains("実用新案登録請求の範囲") Then
                     Call 文中の先頭から文字を挿入する(i, "")
