@@ -302,7 +302,7 @@ Partial Module Definition
         If 末尾位置 > 先頭位置 Then
             文字 = Mid(NoRevDescription, 先頭位置 + 1, 末尾位置 - 先頭位置)
         End If
-        Return Replace(文字, ChrW(12), "")
+        Return Replace(文字, vbFormFeed, "")
     End Function
 
     ' 本文の実施形態範囲を取得する
@@ -343,7 +343,7 @@ Partial Module Definition
         If 末尾位置 > 先頭位置 Then
             文字 = Mid(Description, 先頭位置 + 1, 末尾位置 - 先頭位置)
         End If
-        Return Replace(文字, ChrW(12), "")
+        Return Replace(文字, vbFormFeed, "")
     End Function
     Friend Function 明細書とクレームと要約書の結合範囲を取得する() As 文書範囲
         Dim 範囲 As 文書範囲
@@ -394,11 +394,11 @@ Partial Module Definition
         End If
         Return 範囲
     End Function
-    Public Function 次の項目名(PoSr As Integer) As Integer
+    Public Function 次の項目名(StartPosition As Integer) As Integer
         Dim 位置 As Integer
         Dim tmpinstr As Integer
-        If PoSr <= 0 Then Return 0
-        tmpinstr = PoSr + 1
+        If StartPosition <= 0 Then Return 0
+        tmpinstr = StartPosition + 1
         Do
             tmpinstr = InStr(tmpinstr, Description, "【", vbTextCompare)
             If tmpinstr = 0 Then
@@ -415,7 +415,7 @@ Partial Module Definition
     Friend Function 図面の説明文字を取得する() As String()
         Dim Startposition As Integer
         Dim Endposition As Integer
-        Dim DrawBegin As Integer
+        Dim DrawIndex As Integer
         IndexOfDrawings = ""
         Dim 図面の説明(0) As String
         Startposition = InStr(1, NoRevDescription, "【図面の簡単な説明】", vbTextCompare)
@@ -426,14 +426,14 @@ Partial Module Definition
             If Startposition > 実施形態範囲.開始 Then
                 Exit Do
             Else
-                ReDim Preserve 図面の説明(DrawBegin)
+                ReDim Preserve 図面の説明(DrawIndex)
                 Endposition = InStr(Startposition, NoRevDescription, "】", vbTextCompare)
                 IndexOfDrawings = IndexOfDrawings & Mid(NoRevDescription, Startposition, Endposition - Startposition + 1)
                 Endposition = InStr(Startposition, NoRevDescription, vbCr, vbTextCompare)
-                図面の説明(DrawBegin) = Mid(NoRevDescription, Startposition, Endposition - Startposition)
+                図面の説明(DrawIndex) = Mid(NoRevDescription, Startposition, Endposition - Startposition)
                 Startposition = Endposition
             End If
-            DrawBegin = DrawBegin + 1
+            DrawIndex = DrawIndex + 1
         Loop
 
         IndexOfDrawings = StrConv(IndexOfDrawings, vbWide)

@@ -141,11 +141,11 @@ Partial Module Definition
 
         Dim FRet = False
 
-        Dim SubKeyPas As String = "Software\VB and VBA Program Settings\" & RKey1
+        Dim SubKeyPath As String = "Software\VB and VBA Program Settings\" & RKey1
 
         Dim ResKey As Microsoft.Win32.RegistryKey
 
-        ResKey = Registry.CurrentUser.OpenSubKey(SubKeyPas)
+        ResKey = Registry.CurrentUser.OpenSubKey(SubKeyPath)
 
         If ResKey Is Nothing = False Then
 
@@ -204,13 +204,13 @@ Partial Module Definition
 
     End Sub
 
-    Friend Function 符号数字変換(i As String) As Double
+    Friend Function 符号数字変換(符号 As String) As Double
         Dim sg As String = ""
         Dim rtn As Double = 0
         Dim j As Integer
-        For j = 1 To Len(i)
-            If Mid(i, j, 1) Like 正規数字 Then
-                sg = sg & Mid(i, j, 1)
+        For j = 1 To Len(符号)
+            If Mid(符号, j, 1) Like 正規数字 Then
+                sg = sg & Mid(符号, j, 1)
             Else
                 Exit For
             End If
@@ -221,25 +221,25 @@ Partial Module Definition
             rtn = CDbl(sg)
             ' j already points at the first non-digit, so each later character adds its narrow
             ' code times 0.01^j. For example, "12a" gives 12 + 97 × 0.01^3 = 12.000097.
-            For j = j To Len(i)
+            For j = j To Len(符号)
                 ' Characters from "、" on are ignored, so "10、11" sorts as 10.
-                If Mid(i, j, 1) = "、" Then
+                If Mid(符号, j, 1) = "、" Then
                     Exit For
-                ElseIf Mid(i, j, 1) Like 正規英字 Then
-                    rtn = rtn + Asc(StrConv(Mid(i, j, 1), vbNarrow)) * 0.01 ^ j
+                ElseIf Mid(符号, j, 1) Like 正規英字 Then
+                    rtn = rtn + Asc(StrConv(Mid(符号, j, 1), vbNarrow)) * 0.01 ^ j
                 Else
-                    rtn = rtn + Asc(StrConv(Mid(i, j, 1), vbNarrow)) * 0.01 ^ j
+                    rtn = rtn + Asc(StrConv(Mid(符号, j, 1), vbNarrow)) * 0.01 ^ j
                 End If
             Next
         Else
-            For j = 1 To Len(i)
-                If Mid(i, j, 1) = "、" Then
+            For j = 1 To Len(符号)
+                If Mid(符号, j, 1) = "、" Then
                     Exit For
-                ElseIf Mid(i, j, 1) Like 正規英字 Then
+                ElseIf Mid(符号, j, 1) Like 正規英字 Then
                     ' With no leading digits, "A" gives 65 × 10^15 × 0.01 = 6.5E14.
-                    rtn = rtn + Asc(StrConv(Mid(i, j, 1), vbNarrow)) * (10 ^ 15) * 0.01 ^ j
+                    rtn = rtn + Asc(StrConv(Mid(符号, j, 1), vbNarrow)) * (10 ^ 15) * 0.01 ^ j
                 Else
-                    rtn = rtn + Asc(StrConv(Mid(i, j, 1), vbNarrow)) * (10 ^ 15) * 0.01 ^ j
+                    rtn = rtn + Asc(StrConv(Mid(符号, j, 1), vbNarrow)) * (10 ^ 15) * 0.01 ^ j
                 End If
             Next
         End If

@@ -10,11 +10,11 @@ Partial Module Definition
     ''' <summary>
     ''' On Error Resume Next lets one bad position be skipped while the rest are still coloured.
     ''' </summary>
-    Friend Sub 位置に基づいて着色する(PantPositions() As PaintPositions, Color As WdColor)
+    Friend Sub 位置に基づいて着色する(Positions() As PaintPositions, Color As WdColor)
         On Error Resume Next
-        If PantPositions Is Nothing Then Exit Sub
+        If Positions Is Nothing Then Exit Sub
         Dim bl As PaintPositions
-        For Each bl In PantPositions
+        For Each bl In Positions
             objDoc.Range(bl.開始, bl.終了).Font.Color = Color
         Next
     End Sub
@@ -298,9 +298,7 @@ Partial Module Definition
     Friend Sub SelectNextColor(objColor As WdColor)
         BusyBackandForth = True
         Try
-            Dim Find As Find
-            Find = objSelect.Find
-            With Find
+            With objSelect.Find
                 .ClearFormatting()
                 .Replacement.ClearFormatting()
                 ' Empty text with Format on turns this into a search on font colour only.

@@ -55,7 +55,7 @@ Partial Module Definition
 
         Dim enc As System.Text.Encoding =
             System.Text.Encoding.GetEncoding("Shift_JIS")
-        Dim hankaku As String = "【書類名】図面<br>" & vbCr
+        Dim drawingHtml As String = "【書類名】図面<br>" & vbCr
         Htmlファイルを作成する(CurrentFile, NewFile)
 
         Try
@@ -64,10 +64,10 @@ Partial Module Definition
                 oldcode = oldcode.Replace("【書類名】図面", "")
                 oldcode = oldcode.Replace("</body>", "")
                 For i = 0 To UBound(図面解説)
-                    hankaku &= 図面解説(i) & "<br>" & vbCr & "<IMG SRC=""" & RefKeyword(i).符号 & """ ><br>" & vbCr
+                    drawingHtml &= 図面解説(i) & "<br>" & vbCr & "<IMG SRC=""" & RefKeyword(i).符号 & """ ><br>" & vbCr
                 Next
-                hankaku &= "</body>" & vbCr & "</html>"
-                newhtmcode = oldcode.Replace("</html>", hankaku)
+                drawingHtml &= "</body>" & vbCr & "</html>"
+                newhtmcode = oldcode.Replace("</html>", drawingHtml)
                 sr.Close()
             End Using
         Catch
@@ -134,7 +134,7 @@ Partial Module Definition
 
         Dim enc As System.Text.Encoding =
             System.Text.Encoding.GetEncoding("Shift_JIS")
-        Dim hankaku As String = ""
+        Dim drawingHtml As String = ""
         Htmlファイルを作成する(CurrentFile, NewFile, 図題)
 
         Try
@@ -142,10 +142,10 @@ Partial Module Definition
                 Dim oldcode As String = sr.ReadToEnd()
                 oldcode = oldcode.Replace("</body>", "")
                 For i = 0 To UBound(図題)
-                    hankaku &= StrConv(図題(i).名前, VbStrConv.Wide) & "<br>" & vbCr & "<IMG SRC=""" & RefKeyword(i).符号 & """ ><br>" & vbCr
+                    drawingHtml &= StrConv(図題(i).名前, VbStrConv.Wide) & "<br>" & vbCr & "<IMG SRC=""" & RefKeyword(i).符号 & """ ><br>" & vbCr
                 Next
-                hankaku &= "</body>" & vbCr & "</html>"
-                newhtmcode = oldcode.Replace("</html>", hankaku)
+                drawingHtml &= "</body>" & vbCr & "</html>"
+                newhtmcode = oldcode.Replace("</html>", drawingHtml)
             End Using
         Catch
             MsgBox("htmファイルの読込みに失敗しました。")
@@ -182,21 +182,21 @@ Partial Module Definition
         ofd.CheckFileExists = True
         ofd.CheckPathExists = True
 
-        Dim htmlfiles As String()
+        Dim imageFiles As String()
 
         Dim result = ofd.ShowDialog()
         If result = Windows.Forms.DialogResult.OK Then
             ofd.Dispose()
-            htmlfiles = ofd.FileNames
+            imageFiles = ofd.FileNames
         ElseIf result = Windows.Forms.DialogResult.Cancel Then
             ofd.Dispose()
-            htmlfiles = {Nothing}
+            imageFiles = {Nothing}
         Else
             ofd.Dispose()
             Return Nothing
         End If
 
-        Return htmlfiles
+        Return imageFiles
 
     End Function
 

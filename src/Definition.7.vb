@@ -15,16 +15,9 @@ Partial Friend Module Definition
         IgnoreWindowselectchange = True
         On Error Resume Next
         StartProc(True, True, False, True)
-        Dim indexParagraphAlignment As WdParagraphAlignment = WdParagraphAlignment.wdAlignParagraphCenter
-
-        Dim indexWdSeekView As WdSeekView = WdSeekView.wdSeekMainDocument
-        Dim indexWdSeekPage As WdSeekView = WdSeekView.wdSeekCurrentPageHeader
-        Dim indexWdSeekFooter As WdSeekView = WdSeekView.wdSeekCurrentPageFooter
-        Dim indexParagraphAlignmentLeft As WdParagraphAlignment = WdParagraphAlignment.wdAlignParagraphLeft
         Dim strDocumentname As String
 
-        Dim windows As Word.Window = objDoc.ActiveWindow
-        Dim viewtype As Word.WdViewType = Word.WdViewType.wdPrintView
+        Dim docWindow As Word.Window = objDoc.ActiveWindow
         ' Every header and footer in every section is cleared first, so repeated runs do not stack
         ' page numbers or file names.
         For Each objSection As Word.Section In objDoc.Sections
@@ -37,16 +30,16 @@ Partial Friend Module Definition
         Next
 
         ' Word moves into headers and footers only in print view, so that view is set first.
-        windows.View.Type = viewtype
-        objApp.ActiveWindow.ActivePane.View.SeekView = indexWdSeekFooter
+        docWindow.View.Type = Word.WdViewType.wdPrintView
+        objApp.ActiveWindow.ActivePane.View.SeekView = WdSeekView.wdSeekCurrentPageFooter
 
-        objSelect.ParagraphFormat.Alignment = indexParagraphAlignment
+        objSelect.ParagraphFormat.Alignment = WdParagraphAlignment.wdAlignParagraphCenter
         ' The footer shows "current page/total pages", such as "3/12", built from a PAGE field, a
         ' slash and a NUMPAGES field.
         objSelect.Fields.Add(objSelect.Range, WdFieldType.wdFieldPage, System.Reflection.Missing.Value, System.Reflection.Missing.Value)
         objSelect.TypeText("/")
         objSelect.Fields.Add(objSelect.Range, WdFieldType.wdFieldEmpty, "NUMPAGES ", True)
-        objApp.ActiveWindow.ActivePane.View.SeekView = indexWdSeekView
+        objApp.ActiveWindow.ActivePane.View.SeekView = WdSeekView.wdSeekMainDocument
         strDocumentname = objDoc.FullName
         ' This keeps the text between the last "\" and the first "." after it in the full path. For
         ' example, "C:\work\draft.docx" gives last "\" = 8 and first "." after it = 14, so Mid(…,
@@ -55,10 +48,10 @@ Partial Friend Module Definition
         If InStr(strDocumentname, "\") > 0 Then
             strDocumentname = Mid(strDocumentname, InStrRev(strDocumentname, "\") + 1, InStr(InStrRev(strDocumentname, "\"), strDocumentname, ".") - InStrRev(strDocumentname, "\") - 1)
         End If
-        objApp.ActiveWindow.ActivePane.View.SeekView = indexWdSeekPage
-        objSelect.ParagraphFormat.Alignment = indexParagraphAlignmentLeft
+        objApp.ActiveWindow.ActivePane.View.SeekView = WdSeekView.wdSeekCurrentPageHeader
+        objSelect.ParagraphFormat.Alignment = WdParagraphAlignment.wdAlignParagraphLeft
         objSelect.Text = strDocumentname
-        objApp.ActiveWindow.ActivePane.View.SeekView = indexWdSeekView
+        objApp.ActiveWindow.ActivePane.View.SeekView = WdSeekView.wdSeekMainDocument
         EndProc(True, True, True)
         IgnoreWindowselectchange = False
     End Sub
@@ -68,11 +61,6 @@ Partial Friend Module Definition
         StartProc(True, True, False, True)
 
 
-        Dim indexWdRevisionType_wdRevisionInsert As WdRevisionType = WdRevisionType.wdRevisionInsert
-        Dim tindexWdRevisionType_wdRevisionDelete As WdRevisionType = WdRevisionType.wdRevisionDelete
-        Dim indexWdStoryType_wdMainTextStory As WdStoryType = WdStoryType.wdMainTextStory
-        Dim indexWdUnderline_wdUnderlineSingle As WdUnderline = WdUnderline.wdUnderlineSingle
-        Dim indexWdUnderline_wdUnderlineNone As WdUnderline = WdUnderline.wdUnderlineNone
         Dim orgdoc As Document = objDoc
 
         objApp.ActiveWindow.WindowState = Word.WdWindowState.wdWindowStateMaximize
@@ -88,7 +76,7 @@ Partial Friend Module Definition
         ' Tracking is off in both documents, so the copy and paste do not record new revisions.
         ' The revisions carried by the pasted text remain and are processed below.
         orgdoc.TrackRevisions = False
-        orgdoc.StoryRanges(indexWdStoryType_wdMainTextStory).Copy()
+        orgdoc.StoryRanges(WdStoryType.wdMainTextStory).Copy()
         tempdoc.TrackRevisions = False
         tempdoc.Range(0, 0).Paste()
         tempdoc.Range(0, 0).Select()
@@ -100,20 +88,20 @@ Partial Friend Module Definition
             Select Case obj校閲.Type
                 ' Inserted text is underlined and then accepted, so it stays in the copy as plain
                 ' text marked by the underline.
-                Case indexWdRevisionType_wdRevisionInsert
-                    r.Font.Underline = indexWdUnderline_wdUnderlineSingle
+                Case WdRevisionType.wdRevisionInsert
+                    r.Font.Underline = WdUnderline.wdUnderlineSingle
                     r.Revisions.AcceptAll()
-                Case tindexWdRevisionType_wdRevisionDelete
+                Case WdRevisionType.wdRevisionDelete
                     ' If the deletion starts the copy or the character before it is not underlined,
                     ' and no revision follows, the range is widened by one character on each side.
                     ' After the deleted text is accepted away, the neighbouring characters are left
                     ' underlined to mark where the deletion was.
-                    If (r.Start = 0 OrElse tempdoc.Range(r.Start - 1, r.Start).Font.Underline = indexWdUnderline_wdUnderlineNone) _
+                    If (r.Start = 0 OrElse tempdoc.Range(r.Start - 1, r.Start).Font.Underline = WdUnderline.wdUnderlineNone) _
                             And tempdoc.Range(r.End, r.End + 1).Revisions.Count = 0 Then
                         r.MoveStart(WdUnits.wdCharacter, -1)
                         r.MoveEnd(WdUnits.wdCharacter, 1)
                     End If
-                    r.Font.Underline = indexWdUnderline_wdUnderlineSingle
+                    r.Font.Underline = WdUnderline.wdUnderlineSingle
                     r.Revisions.AcceptAll()
                 ' Other revision types are accepted without any underline.
                 Case Else
@@ -148,15 +136,13 @@ Partial Friend Module Definition
         If oRange Is Nothing Then
             Throw New ArgumentNullException("oRange")
         End If
-        Dim indexWdUnderline_wdUnderlineSingle As WdUnderline = WdUnderline.wdUnderlineSingle
-        Dim indexWdUnderline_wdUnderlineNone As WdUnderline = WdUnderline.wdUnderlineNone
 
         With oRange.Range(0, 0).Find
             .ClearFormatting()
             .Replacement.ClearFormatting()
             .Text = text
-            .Font.Underline = indexWdUnderline_wdUnderlineSingle
-            .Replacement.Font.Underline = indexWdUnderline_wdUnderlineNone
+            .Font.Underline = WdUnderline.wdUnderlineSingle
+            .Replacement.Font.Underline = WdUnderline.wdUnderlineNone
             .Forward = True
             .Wrap = WdFindWrap.wdFindContinue
             .MatchFuzzy = False
@@ -184,10 +170,10 @@ Partial Friend Module Definition
             Else
                 SelectPreviousColor(EmbError)
             End If
-            Dim HihglightStart As Integer = objDoc.ActiveWindow.Selection.Range.Start
+            Dim HighlightStart As Integer = objDoc.ActiveWindow.Selection.Range.Start
             ' A match preceded by EmbNumeric-coloured text triggers one more search backward from
             ' the match start.
-            If objDoc.Range(HihglightStart - 1, HihglightStart).Font.Color = EmbNumeric Then
+            If objDoc.Range(HighlightStart - 1, HighlightStart).Font.Color = EmbNumeric Then
                 objSelect.Collapse(WdCollapseDirection.wdCollapseStart)
                 SelectPreviousColor(EmbError)
             End If
@@ -208,9 +194,9 @@ Partial Friend Module Definition
         With objSelect
             .Collapse(WdCollapseDirection.wdCollapseEnd)
             SelectNextColor(EmbError)
-            Dim HihglightStart As Integer = objDoc.ActiveWindow.Selection.Range.End
+            Dim HighlightEnd As Integer = objDoc.ActiveWindow.Selection.Range.End
             ' A match followed by EmbNumeric-coloured text triggers one more search forward.
-            If objDoc.Range(HihglightStart, HihglightStart + 1).Font.Color = EmbNumeric Then
+            If objDoc.Range(HighlightEnd, HighlightEnd + 1).Font.Color = EmbNumeric Then
                 SelectNextColor(EmbError)
             End If
 
@@ -247,7 +233,7 @@ Partial Friend Module Definition
         Dim Previous3Text As String,
             Previous2Text As String,
             PreviousText As String,
-            PreviousText2 As String,
+            Previous4Text As String,
             CurrentText As String,
             FollowingText As String,
             Following2Text As String,
@@ -266,7 +252,7 @@ Partial Friend Module Definition
             PreviousText = objDoc.Range(intcursor - 1, intcursor).Text
             Previous2Text = objDoc.Range(intcursor - 2, intcursor).Text
             Previous3Text = objDoc.Range(intcursor - 3, intcursor).Text
-            PreviousText2 = objDoc.Range(intcursor - 4, intcursor).Text
+            Previous4Text = objDoc.Range(intcursor - 4, intcursor).Text
             CurrentText = objDoc.Range(intcursor, intcursor + 1).Text
             FollowingText = objDoc.Range(intcursor, intcursor + 2).Text
             Following2Text = objDoc.Range(intcursor, intcursor + 3).Text
@@ -296,15 +282,15 @@ Partial Friend Module Definition
                     NewFollowingOffset = 1
                 End If
             End If
-            If PreviousText2 = "、及び、" Or PreviousText2 = "、又は、" Then
+            If Previous4Text = "、及び、" Or Previous4Text = "、又は、" Then
                 NewPreviousOffset = -4
                 NewFollowingOffset = 0
             End If
             'ここまで
             If NewPreviousOffset = 0 And NewFollowingOffset = 0 _
             OrElse Not 文字を置き換える(NewPreviousOffset, NewFollowingOffset, "、" + Replacetext) Then
-                ' Stage 2: "、X" without a trailing comma becomes Replacetext alone, dropping the
-                ' leading comma.
+                ' "、X" without a trailing comma becomes Replacetext alone, dropping the leading
+                ' comma.
                 If Previous3Text = "、及び" Or Previous3Text = "、又は" Then
                     NewPreviousOffset = -3
                     NewFollowingOffset = 0
@@ -331,7 +317,7 @@ Partial Friend Module Definition
                 If NewPreviousOffset = 0 And NewFollowingOffset = 0 _
                 OrElse Not 文字を置き換える(NewPreviousOffset, NewFollowingOffset, Replacetext) Then
 
-                    ' Stage 3: a doubled "、、" at the caret becomes "、" + Replacetext + "、".
+                    ' A doubled "、、" at the caret becomes "、" + Replacetext + "、".
                     ' Repeated calls cycle through these comma forms.
                     If Previous2Text = "、、" Then
                         NewPreviousOffset = -2

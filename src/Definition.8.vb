@@ -4,7 +4,6 @@ Imports WordAddIn1.Assist
 Imports System.Threading
 Imports System.Runtime.InteropServices
 Imports System.Text.RegularExpressions
-Imports WordAddIn1.GetText
 
 Partial Module Definition
     Friend Const 正規括弧forRegEx As String = "[（）＜＞『』「」［］\(\)\<\>\[\]]"

@@ -252,11 +252,11 @@ Module HighLight
     '*********************************************************************************************
     Friend Sub シェーディングを削除する(ByVal RemoveHighLightColor As Word.WdColor)
         If BusyRemoveShading = False Then
-            Dim sth               As Word.Range = objDoc.Range
-            If sth IsNot Nothing Then
+            Dim rng               As Word.Range = objDoc.Range
+            If rng IsNot Nothing Then
                 BusyRemoveShading = True     ' 関数であると設定する
                 Try
-                    With sth.Find
+                    With rng.Find
                         '検索設定をクリア
                         .ClearFormatting()
                         .Replacement.ClearFormatting()
@@ -277,10 +277,10 @@ Module HighLight
                         '再帰検索
                         While (.Execute())
                             ' シェーディング属性を削除
-                            sth.Font.Shading.BackgroundPatternColor = Word.WdColor.wdColorAutomatic
+                            rng.Font.Shading.BackgroundPatternColor = Word.WdColor.wdColorAutomatic
 
                             ' タイトル範囲を更新してループ
-                            sth.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
+                            rng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
                         End While
 
                     End With
@@ -305,13 +305,13 @@ Module HighLight
     ' 備考          :
     '
     '*********************************************************************************************
-    Friend Function シェーディングがある(ByVal RemoveHighLightColor As Word.WdColor) As Boolean
-        Dim sth               As Word.Range
+    Friend Function シェーディングがある(ByVal ShadingColor As Word.WdColor) As Boolean
+        Dim rng               As Word.Range
         Try
-            sth = objDoc.Range(0, 0)
-            If sth Is Nothing Then Return False
+            rng = objDoc.Range(0, 0)
+            If rng Is Nothing Then Return False
 
-            With sth.Find
+            With rng.Find
                 '検索設定をクリア
                 .ClearFormatting()
                 .Replacement.ClearFormatting()
@@ -319,7 +319,7 @@ Module HighLight
                 .Text = ""
 
                 ' 背景色を設定
-                .Font.Shading.BackgroundPatternColor = RemoveHighLightColor
+                .Font.Shading.BackgroundPatternColor = ShadingColor
 
                 ' 実行
                 .Format = True
