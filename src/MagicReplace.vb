@@ -79,7 +79,7 @@ Module MagicReplace
             OriginalRange = Definition.objDoc.Range(SelectionStart, SelectionEnd - 1)
             ExOriginalRange = Definition.objDoc.Range(SelectionStart - 1, SelectionEnd)
             Definition.objSelect.Collapse(WdCollapseDirection.wdCollapseEnd)
-            Definition.objSelect.MoveLeft(WdUnits.wdCharacter, 1, 0)
+            Definition.objSelect.MoveLeft(WdUnits.wdCharacter, 1, WdMovementType.wdMove)
         Else
             OriginalRange = Definition.objDoc.Range(SelectionStart, SelectionEnd)
             ' ExOriginalRange is one character wider on each side. OriginalRangeを再定義する rebuilds

@@ -15,8 +15,8 @@ Module MagicSelect
             Exit Sub
         End If
 
-        Dim SentenceStart As Integer = objSelect.Start
-        Dim SentenceEnd As Integer = objSelect.End
+        Dim SelectionStart As Integer = objSelect.Start
+        Dim SelectionEnd As Integer = objSelect.End
         'テキスト画面で検索時かつCtrlキー使用時一瞬選択範囲を作る
         '選択した場合はStart、End、Lenが0になるので無視する
 
@@ -25,59 +25,59 @@ Module MagicSelect
             If シェーディングがある(MagicSelectColor) Then シェーディングを削除する(MagicSelectColor)
             Description = GetDescription() '文書全体を取得
             '①選択した文字列を変数に取得する
-            If SentenceStart = 0 Or SentenceEnd >= Len(Description) - 1 Then
+            If SelectionStart = 0 Or SelectionEnd >= Len(Description) - 1 Then
                 アシスト実行の終了処理を行う()
                 Exit Sub
             End If
 
-            If SentenceStart = SentenceEnd Then 'カーソルのみ
-                MagicReplace.選択範囲を拡張する(SentenceStart, SentenceEnd, "[一-鶴ァ-ヴＡ-Ｚａ-ｚA-Za-zΑ-Ωα-ω０-９0-9ー－]")
+            If SelectionStart = SelectionEnd Then 'カーソルのみ
+                MagicReplace.選択範囲を拡張する(SelectionStart, SelectionEnd, "[一-鶴ァ-ヴＡ-Ｚａ-ｚA-Za-zΑ-Ωα-ω０-９0-9ー－]")
             End If
             '全て検出された選択された文字列の文字数は1文字より多く、80文字より少ない
-            If SentenceEnd - SentenceStart <= 1 Or SentenceEnd - SentenceStart > 80 Then
+            If SelectionEnd - SelectionStart <= 1 Or SelectionEnd - SelectionStart > 80 Then
                 アシスト実行の終了処理を行う()
                 Exit Sub
             End If
 
             ' Mid is 1-based while Word positions are 0-based, hence the +1.
-            Dim SelectedWord As String = Mid(Description, SentenceStart + 1, SentenceEnd - SentenceStart) '選択された文字列
+            Dim SelectedWord As String = Mid(Description, SelectionStart + 1, SelectionEnd - SelectionStart) '選択された文字列
 
             '選択された文字列の個数を数える
-            Dim интNu As Integer = 文字の個数を調べる(Description, SelectedWord, False)
+            Dim intMatchCount As Integer = 文字の個数を調べる(Description, SelectedWord, False)
 
             ' This flag blocks re-entry until MagicSelectEnd clears it.
             RunMagicSelect = True
-            MagicSelectStartPosition = SentenceStart
-            MagicSelectEndPosition = SentenceEnd
+            MagicSelectStartPosition = SelectionStart
+            MagicSelectEndPosition = SelectionEnd
 
             Dim SelectedString As String
-            SelectedString = objDoc.Range(SentenceStart, SentenceEnd).Text 'ドキュメントから検索したいテキストを取得
+            SelectedString = objDoc.Range(SelectionStart, SelectionEnd).Text 'ドキュメントから検索したいテキストを取得
 
             '同じテキストを検索し、シェーディングする
             Dim Paints(0) As PaintPositions
 
             Dim i As Integer = 1
-            Dim intCount As Integer
+            Dim intFoundPos As Integer
             Dim intStartDocPos As Integer = 1
             Dim intLastDocPos As Integer = Len(Description)
             Dim j As Integer = 0
             Do While i <= intLastDocPos
                 ' Search starts at i, so each hit is a 1-based offset in Description.
                 ' CompareMethod.Text makes matching case-insensitive.
-                intCount = InStr(i, Mid(Description, intStartDocPos, intLastDocPos - intStartDocPos), SelectedString, CompareMethod.Text)
-                If intCount = 0 Then
+                intFoundPos = InStr(i, Mid(Description, intStartDocPos, intLastDocPos - intStartDocPos), SelectedString, CompareMethod.Text)
+                If intFoundPos = 0 Then
                     Exit Do
                 Else
                     Dim Index As Integer = j
                     ReDim Preserve Paints(Index)
                     ' Subtracting 1 turns the 1-based InStr offset into the 0-based Word range
                     ' start. For example, offset 5 with a 3-character string shades range 4 to 7.
-                    Paints(Index).開始 = intCount - 1
-                    Paints(Index).終了 = intCount + Len(SelectedString) - 1
+                    Paints(Index).開始 = intFoundPos - 1
+                    Paints(Index).終了 = intFoundPos + Len(SelectedString) - 1
                     j += 1
                     ' Restarting one character after the hit lets overlapping matches be found
                     ' too.
-                    i = intCount + 1
+                    i = intFoundPos + 1
                 End If
             Loop
 
@@ -88,8 +88,8 @@ Module MagicSelect
             Dim StartString As String
             ' The ordinal is the count of matches before the selection plus one. Two earlier
             ' matches out of five give "3 / 5".
-            StartString = 文字の個数を調べる(Left(Description, SentenceStart), SelectedWord, False) + 1 & " / " ' "開始位置は何番目"
-            Dim Label1String As String = StartString & интNu
+            StartString = 文字の個数を調べる(Left(Description, SelectionStart), SelectedWord, False) + 1 & " / " ' "開始位置は何番目"
+            Dim Label1String As String = StartString & intMatchCount
 
             '実行カーソル位置を調べて、マジックシェイプの位置は実行カーソルの真ん中だけ右上
             Position = Control.MousePosition
@@ -100,7 +100,7 @@ Module MagicSelect
             With MagicSelectLabel
 
                 '1つ検出の場合は赤に、複数の場合は黄色に
-                If интNu = 1 Then
+                If intMatchCount = 1 Then
                     .BackColor = Color.FromName("LightPink")
                 Else
                     .BackColor = Color.FromName("PeachPuff")

@@ -784,7 +784,7 @@ Friend Class Main
     Private Sub Mainによる初期設定をする()
         ' ActHook is 0 before initialisation and 2 after it. The check keeps hooks and forms from
         ' being created twice.
-        If ActHook = 0 Then
+        If ActHook = ActHookNothing Then
             objKeyhook = New KeyHook
             objMousehook = New MouseHook
             objInit = New Init
@@ -797,20 +797,20 @@ Friend Class Main
             ' Setting the license layout here makes the controls match LoginStatus once the hooks
             ' and forms exist.
             Main.ボタンのライセンスセット()
-            ActHook = 2
+            ActHook = ActHookInMain
         End If
     End Sub
 
     Private Sub Mainによる初期設定を解除する()
         ' Only the hooks and objInit are released here. The forms created at initialisation are
         ' disposed when the next initialisation replaces them, or dropped in 終了処理.
-        If ActHook = 2 Then
+        If ActHook = ActHookInMain Then
             objKeyhook.UnHook()
             objMousehook.UnHook()
             objKeyhook = Nothing
             objMousehook = Nothing
             objInit = Nothing
-            ActHook = 0
+            ActHook = ActHookNothing
         End If
     End Sub
 
@@ -1043,8 +1043,8 @@ Friend Class Main
         objDoc.Range(0, 0).Select()
 
         ' The HTML copy is always written to the desktop, never next to the document.
-        Dim FileNameFromDocument As String = "ForUpload.htm"
-        Dim FilePath As String = Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory) & "\" & FileNameFromDocument
+        Dim UploadFileName As String = "ForUpload.htm"
+        Dim FilePath As String = Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory) & "\" & UploadFileName
         ' Picks a free name on the desktop. For example, if ForUpload.htm and ForUpload(1).htm
         ' both exist, the result is ForUpload(2).htm. If every name up to ForUpload(29).htm
         ' exists, the loop ends on ForUpload(30).htm without testing it. Replace changes every
@@ -1054,12 +1054,12 @@ Friend Class Main
                 Exit For
             End If
             If counter = 1 Then
-                FileNameFromDocument = FileNameFromDocument.Replace(".", "(" & counter & ").")
+                UploadFileName = UploadFileName.Replace(".", "(" & counter & ").")
             Else
-                FileNameFromDocument = FileNameFromDocument.Replace("(" & counter - 1 & ").", "(" &
+                UploadFileName = UploadFileName.Replace("(" & counter - 1 & ").", "(" &
                                        counter & ").")
             End If
-            FilePath = Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory) & "\" & FileNameFromDocument
+            FilePath = Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory) & "\" & UploadFileName
         Next
         Try
             ' After SaveAs2 the open document is the HTML file. Later saves, and settings keyed by

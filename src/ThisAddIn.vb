@@ -26,9 +26,9 @@ Public NotInheritable Class ThisAddIn
                     ' When other documents stay open, objDoc moves to the first one that is not
                     ' the active document, and its stored setting is re-evaluated.
                     If objApp.Documents.Count > 1 Then
-                        For Each Doc_Renamed As Word.Document In objApp.Documents
-                            If Doc_Renamed IsNot objApp.ActiveDocument Then
-                                objDoc = Doc_Renamed
+                        For Each openDoc As Word.Document In objApp.Documents
+                            If openDoc IsNot objApp.ActiveDocument Then
+                                objDoc = openDoc
                                 objSelect = objDoc.ActiveWindow.Selection
                                 Try
                                     ' Only an exact ordinal "True" enables the document. A missing
@@ -184,7 +184,7 @@ Public NotInheritable Class ThisAddIn
         ' ActHook is 0 when nothing is installed and 1 when it is, so a second set of hooks and
         ' forms is never created. Forms left from an earlier start are disposed as new ones replace
         ' them.
-        If ActHook = 0 Then
+        If ActHook = ActHookNothing Then
             objKeyhook = New KeyHook
             objMousehook = New MouseHook
             objInit = New Init
@@ -195,20 +195,20 @@ Public NotInheritable Class ThisAddIn
             LargeWindow = New Form大ウィンドウ()
             MagicSelectLabel = New Form件数()
             Main.ボタンのライセンスセット()
-            ActHook = 1
+            ActHook = ActHookInThisaddin
         End If
     End Sub
 
     Private Sub Thisaddinによる初期設定を解除する()
         ' Hooks are unhooked before their references are dropped. The forms created at setup are
         ' kept until the next setup replaces them.
-        If ActHook = 1 Then
+        If ActHook = ActHookInThisaddin Then
             objKeyhook.UnHook()
             objMousehook.UnHook()
             objKeyhook = Nothing
             objMousehook = Nothing
             objInit = Nothing
-            ActHook = 0
+            ActHook = ActHookNothing
         End If
     End Sub
 
@@ -295,10 +295,10 @@ Public NotInheritable Class ThisAddIn
                         End If
                         Exit Sub
                     End If
-                    Dim ajustedCursor As Boolean = False
+                    Dim adjustedCursor As Boolean = False
                     ' After a left click with a recorded earlier position, colouring starts from
                     ' 一つ前の選択位置 rather than from the new selection end.
-                    If LeftClicked = True AndAlso 一つ前の選択位置 > 0 Then ajustedCursor = True
+                    If LeftClicked = True AndAlso 一つ前の選択位置 > 0 Then adjustedCursor = True
                     ' BusySelectChange blocks re-entry while this handler edits the document.
                     ' Every exit after this line must clear it, and the outer Catch falls through
                     ' to the reset below.
@@ -388,7 +388,7 @@ Public NotInheritable Class ThisAddIn
                     UndoStart()
                     ' Both calls pass 10. The earlier position is paired with True and the
                     ' selection end with False.
-                    If ajustedCursor = True Then
+                    If adjustedCursor = True Then
                         入力した文字の色を変更する(一つ前の選択位置, True, 10)
                     Else
                         入力した文字の色を変更する([WEnd], False, 10)

@@ -13,23 +13,23 @@ Module WordComplemention
             ' Two paragraph marks just before the caret mean an empty line was just made, and that
             ' is not completed.
             If String.Equals(objDoc.Range(選択位置 - 2, 選択位置).Text, vbCr & vbCr, StringComparison.Ordinal) Then Return False
-            Dim lletter = objDoc.Range(選択位置 - RegisterMaxLength, 選択位置).Text
+            Dim Letter = objDoc.Range(選択位置 - RegisterMaxLength, 選択位置).Text
             ' A trailing paragraph mark is dropped so that matching sees only the typed
             ' characters.
-            If Right(lletter, 1) = vbCr Then lletter = Left(lletter, Len(lletter) - 1)
-            If String.IsNullOrEmpty(lletter) Then Return False
+            If Right(Letter, 1) = vbCr Then Letter = Left(Letter, Len(Letter) - 1)
+            If String.IsNullOrEmpty(Letter) Then Return False
 
             ' Each matcher returns 1 when it handled the input, -1 to stop, and 0 to pass on.
             ' Partial name matches are tried before exact names, and signs come last.
-            Dim Ret = 名称が一部マッチしたら選択リストを出力する(lletter)
+            Dim Ret = 名称が一部マッチしたら選択リストを出力する(Letter)
             If Ret = 1 Then Return True
             If Ret = -1 Then Return False
 
-            Dim Res = 名称が完全マッチしたら符号を挿入する(lletter)
+            Dim Res = 名称が完全マッチしたら符号を挿入する(Letter)
             If Res = 1 Then Return True
             If Res = -1 Then Return False
 
-            If 符号が一部マッチしたら選択リストを出力する(lletter) Then Return True
+            If 符号が一部マッチしたら選択リストを出力する(Letter) Then Return True
 
         Catch
         End Try
@@ -43,10 +43,10 @@ Module WordComplemention
 
         With objDoc
             If 選択位置 - RegisterMaxLength > 0 Then
-                Dim lletter = .Range(選択位置 - RegisterMaxLength, 選択位置).Text
-                If Right(lletter, 1) = vbCr Then lletter = Left(lletter, Len(lletter) - 1)
-                If String.IsNullOrEmpty(lletter) Then Return
-                名称が完全マッチしたら符号を挿入する(lletter, 符号１つでも入力補完する)
+                Dim Letter = .Range(選択位置 - RegisterMaxLength, 選択位置).Text
+                If Right(Letter, 1) = vbCr Then Letter = Left(Letter, Len(Letter) - 1)
+                If String.IsNullOrEmpty(Letter) Then Return
+                名称が完全マッチしたら符号を挿入する(Letter, 符号１つでも入力補完する)
 
             End If
         End With
@@ -93,9 +93,9 @@ Module WordComplemention
         KeyArray = 符号を分解する(Candidates)
         KeyArray = SortKeywordsOfKeyFrom0(KeyArray)
 
-        Dim Closet = 最も近い符号を取得する(KeyArray)
+        Dim Closest = 最も近い符号を取得する(KeyArray)
 
-        Dim Ret = UseShortForm(KeyArray, Closet)
+        Dim Ret = UseShortForm(KeyArray, Closest)
         If Ret = -1 Then Return -1
         With objSelect
 
@@ -187,8 +187,8 @@ Module WordComplemention
                 Next II
 
                 Candidates = SortKeywordsOfKeyFrom0(Candidates)
-                Dim Closet = 最も近い符号を取得する(Candidates)
-                Dim Ret = UseShortForm(Candidates, Closet)
+                Dim Closest = 最も近い符号を取得する(Candidates)
+                Dim Ret = UseShortForm(Candidates, Closest)
                 If Ret = -1 Then Return -1
                 If 符号をセットする(Candidates(Ret).名称, Candidates(Ret).符号) Then Return 1
                 Return -1
@@ -209,18 +209,18 @@ Module WordComplemention
 
         ' A final kanji or kana character means no sign is being typed.
         If Right(Letter, 1) Like "[一-鶴ァ-ヴぁ-んー]" Then Return False
-        Dim Consonant As String
+        Dim TypedSign As String
         Dim Candidates(0) As Keyword : Dim C As Integer : Dim Max文字 As Integer
-        Consonant = 逆の逆検索で取得する(Letter, Len(Letter), "[Ａ-Ｚａ-ｚA-Za-zΑ-Ωα-ω０-９0-9]")
-        If String.IsNullOrEmpty(Letter) OrElse String.IsNullOrEmpty(Consonant) Then Return False
+        TypedSign = 逆の逆検索で取得する(Letter, Len(Letter), "[Ａ-Ｚａ-ｚA-Za-zΑ-Ωα-ω０-９0-9]")
+        If String.IsNullOrEmpty(Letter) OrElse String.IsNullOrEmpty(TypedSign) Then Return False
 
-        If Len(Letter) > Len(Consonant) Then
-            Dim NextChar = Mid(Letter, Len(Letter) - Len(Consonant), 1)
+        If Len(Letter) > Len(TypedSign) Then
+            Dim NextChar = Mid(Letter, Len(Letter) - Len(TypedSign), 1)
             ' A preceding 第, 図, 表 or 化, or an alphanumeric character, marks a figure or table
             ' number, not a sign.
             If NextChar Like "[第図表化]" OrElse NextChar Like "[Ａ-Ｚａ-ｚA-Za-zΑ-Ωα-ω０-９0-9]" Then Return False
         End If
-        Dim Front As String = Left(Letter, Len(Letter) - Len(Consonant))
+        Dim Front As String = Left(Letter, Len(Letter) - Len(TypedSign))
 
         For Each Warning In 符号の前にあったとき完全一致で削除する文字群
             If Right(Front, Len(Warning)).Equals(Warning, StringComparison.Ordinal) Then Return False
@@ -229,11 +229,11 @@ Module WordComplemention
 
         For I = 1 To UBound(Register)
             If InStr(1, Register(I).符号, "、") = 0 Then
-                If InStr(1, Register(I).符号, Consonant, vbTextCompare) = 0 Then Continue For
+                If InStr(1, Register(I).符号, TypedSign, vbTextCompare) = 0 Then Continue For
                 For II = Len(Register(I).符号) To 1 Step -1
                     ' The sign prefix of length II must equal the last II typed characters,
                     ' ignoring case. Typed "1" with sign "10" gives 重複 1.
-                    If String.Equals(StrConv(Right(Consonant, II), VbStrConv.Wide, 0), StrConv(Left(Register(I).符号, II), VbStrConv.Wide, 0), StringComparison.OrdinalIgnoreCase) = False Then Continue For
+                    If String.Equals(StrConv(Right(TypedSign, II), VbStrConv.Wide, 0), StrConv(Left(Register(I).符号, II), VbStrConv.Wide, 0), StringComparison.OrdinalIgnoreCase) = False Then Continue For
                     ReDim Preserve Candidates(C)
                     Candidates(C).名称 = Register(I).名称
                     Candidates(C).符号 = Register(I).符号
@@ -246,10 +246,10 @@ Module WordComplemention
             Else
                 Dim CuttedSymbol() As String = Split(Register(I).符号, "、")
                 For II = 0 To UBound(CuttedSymbol)
-                    If Consonant <= CuttedSymbol(II) = False Then Continue For  '母音:や　符号:や、す。母音:つ　符号:て、と
-                    If InStr(1, CuttedSymbol(II), Consonant, vbTextCompare) = 0 Then Continue For
+                    If TypedSign <= CuttedSymbol(II) = False Then Continue For  '母音:や　符号:や、す。母音:つ　符号:て、と
+                    If InStr(1, CuttedSymbol(II), TypedSign, vbTextCompare) = 0 Then Continue For
                     For III = Len(CuttedSymbol(II)) To 1 Step -1
-                        If String.Equals(StrConv(Right(Consonant, III), VbStrConv.Wide, 0), StrConv(Left(CuttedSymbol(II), III), VbStrConv.Wide, 0), StringComparison.OrdinalIgnoreCase) = False Then Continue For
+                        If String.Equals(StrConv(Right(TypedSign, III), VbStrConv.Wide, 0), StrConv(Left(CuttedSymbol(II), III), VbStrConv.Wide, 0), StringComparison.OrdinalIgnoreCase) = False Then Continue For
 
                         ' The first multi-sign match also adds the whole "、" list as one entry
                         ' with key 0, ahead of the single signs.
@@ -289,16 +289,16 @@ Module WordComplemention
 
         If OutPut.Length = 1 Then
             ' A single typed character is not expanded into a longer sign.
-            If Len(Consonant) = 1 AndAlso Len(OutPut(0).符号) > 1 Then Return False
-            If Len(Consonant) = 1 AndAlso Len(OutPut(0).符号) = 1 AndAlso String.Equals(StrConv(Consonant, VbStrConv.Wide, 0), StrConv(OutPut(0).符号, VbStrConv.Wide, 0), StringComparison.Ordinal) = False Then Return False
-            名称セット(OutPut(0).名称, OutPut(0).符号, Consonant)
+            If Len(TypedSign) = 1 AndAlso Len(OutPut(0).符号) > 1 Then Return False
+            If Len(TypedSign) = 1 AndAlso Len(OutPut(0).符号) = 1 AndAlso String.Equals(StrConv(TypedSign, VbStrConv.Wide, 0), StrConv(OutPut(0).符号, VbStrConv.Wide, 0), StringComparison.Ordinal) = False Then Return False
+            名称セット(OutPut(0).名称, OutPut(0).符号, TypedSign)
         Else
             OutPut = SortKeywordsOfKeyFrom0(OutPut)
-            Dim Closet = 最も近い符号を取得する(OutPut)
-            Dim Ret = UseShortForm(OutPut, Closet)
+            Dim Closest = 最も近い符号を取得する(OutPut)
+            Dim Ret = UseShortForm(OutPut, Closest)
             ' Cancelling the list still returns True, so the caller tries no other matcher.
             If Ret = -1 Then Return True
-            名称セット(OutPut(Ret).名称, OutPut(Ret).符号, Consonant)
+            名称セット(OutPut(Ret).名称, OutPut(Ret).符号, TypedSign)
 
         End If
         Return True
@@ -383,10 +383,7 @@ Module WordComplemention
         ' Returns the longest end of the text that equals the start of the name. I = 0 always
         ' matches, giving 0.
         For I = Len(名称) To 0 Step -1
-            Dim Strings As String = Right(サーチ対象, I)
-            Dim Label As String = Left(サーチ対象名称, I)
-
-            If Strings.Equals(Label, StringComparison.Ordinal) Then Return I
+            If Right(サーチ対象, I).Equals(Left(サーチ対象名称, I), StringComparison.Ordinal) Then Return I
         Next
         Return 0
     End Function
@@ -456,10 +453,10 @@ Module WordComplemention
     End Function
 
     ''' <summary>
-    ''' Completes a sign being typed: the typed part (Consonant) becomes the whole sign, and the
+    ''' Completes a sign being typed: the typed part (TypedSign) becomes the whole sign, and the
     ''' name goes before it, less the start of the name that is already typed there.
     ''' </summary>
-    Friend Sub 名称セット(ByVal 名称 As String, ByVal 符号 As String, ByVal Consonant As String)
+    Friend Sub 名称セット(ByVal 名称 As String, ByVal 符号 As String, ByVal TypedSign As String)
 
         If 選択位置 <> objSelect.End Then Return
 
@@ -468,7 +465,7 @@ Module WordComplemention
         Try
             ' A paragraph mark just typed stays after the completed sign, with the caret after it.
             Dim 改行 = If(objDoc.Range(選択位置 - 1, 選択位置).Text.Equals(vbCr, StringComparison.Ordinal), 1, 0)
-            Dim 符号開始 = 選択位置 - 改行 - Len(Consonant)
+            Dim 符号開始 = 選択位置 - 改行 - Len(TypedSign)
             Dim 重複 = 名称の重複を検出する(objDoc.Range(符号開始 - Len(名称), 符号開始).Text, 名称)
             objDoc.Range(符号開始, 選択位置 - 改行).Text = Mid(名称, 重複 + 1) & 符号
             Dim 終了 = 符号開始 - 重複 + Len(名称 & 符号)
@@ -524,7 +521,7 @@ Module WordComplemention
                     If CursorBack Then objDoc.Range(選択位置 - 1, 選択位置).Select()
                     .InsertAfter(閉じ括弧)
                     .Collapse(WdCollapseDirection.wdCollapseEnd)
-                    .MoveLeft(WdUnits.wdCharacter, 1, 0)
+                    .MoveLeft(WdUnits.wdCharacter, 1, WdMovementType.wdMove)
                 End With
 
             Catch
