@@ -136,7 +136,7 @@ Partial Module Assist
             Exit Sub
         End If
         ' Runs only while the stored active window has keyboard focus.
-        If ActiveWindowHndle <> NativeMethods.GetFocus() Then
+        If ActiveWindowHandle <> NativeMethods.GetFocus() Then
             Exit Sub
         End If
 

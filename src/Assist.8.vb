@@ -10,7 +10,7 @@ Partial Module Assist
 
         ' Assist only runs while the Word document window holds keyboard focus; otherwise the call
         ' is ignored.
-        If ActiveWindowHndle <> NativeMethods.GetFocus() Then Return
+        If ActiveWindowHandle <> NativeMethods.GetFocus() Then Return
         BusyNav = False
         objSelect = objDoc.ActiveWindow.Selection
         選択位置 = objSelect.End
@@ -267,19 +267,19 @@ JumpMB:
         Call AutoSave()
 
         ' If any background task flag is set, the keyword rebuild is skipped for this keystroke.
-        If event1 OrElse event2 OrElse event3 OrElse event4 OrElse event5 Then
+        If 管理パラメータ取得中 OrElse キーワードリスト取得中 OrElse event3 OrElse event4 OrElse event5 Then
             Return
         End If
 
-        ' The full keyword list is rebuilt off the UI thread. event2 marks it as running, and
+        ' The full keyword list is rebuilt off the UI thread. キーワードリスト取得中 marks it as running, and
         ' failures leave Register unchanged.
-        event2 = True
+        キーワードリスト取得中 = True
         Await Task.WhenAll(Task.Run(Sub()
                                         Try
                                             Register = キーワードリストを取得する(NoRevDescription, NoRevDescription, True, False)
                                         Catch
                                         End Try
-                                        event2 = False
+                                        キーワードリスト取得中 = False
                                     End Sub)).ConfigureAwait(False)
 
     End Sub

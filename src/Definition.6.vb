@@ -418,7 +418,7 @@ Partial Module Definition
     ''' Splits the screen into up to four tiled windows on the active document: each call opens one
     ''' more window until there are four, then each call closes one until one is left again.
     ''' </summary>
-    Friend Sub WindowDivid()
+    Friend Sub WindowDivide()
         If objApp Is Nothing Then objApp = Globals.ThisAddIn.Application
         objDoc = objApp.ActiveDocument
         If objDoc.Windows.Count >= 4 Then WindowIncrease = False

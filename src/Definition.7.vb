@@ -603,8 +603,8 @@ Partial Friend Module Definition
     ''' Each item colours the range from 開始 to 終了 in document offsets. An empty array changes
     ''' nothing.
     ''' </summary>
-    Friend Sub 位置に基づいてハイライトする(PantPositions As PaintPositions(), ColorIndex As WdColorIndex)
-        For Each item As PaintPositions In PantPositions
+    Friend Sub 位置に基づいてハイライトする(Positions As PaintPositions(), ColorIndex As WdColorIndex)
+        For Each item As PaintPositions In Positions
             objDoc.Range(item.開始, item.終了).HighlightColorIndex = ColorIndex
 
         Next

@@ -119,7 +119,7 @@ Partial Module Definition
         End If
     End Sub
     Friend Sub 貼付けの際に着色する()
-        If ActiveWindowHndle <> NativeMethods.GetFocus() OrElse Not objDoc Is objApp.ActiveDocument Then Exit Sub
+        If ActiveWindowHandle <> NativeMethods.GetFocus() OrElse Not objDoc Is objApp.ActiveDocument Then Exit Sub
         BusySelectChange = True
         画面更新を停止する(True)
         PreDescriptionThisaddin = Description
@@ -328,7 +328,7 @@ Partial Module Definition
         End Try
     End Sub
     Friend Sub 矢印を処理する(Arrow As Keys)
-        If IgnoreWindowselectchange OrElse BusyMagicReplace OrElse BusyRemoveShading OrElse BusyComp OrElse BusyUndo OrElse BusyBackandForth OrElse BusySelectChange OrElse KeyBufferEnable OrElse ActiveWindowHndle <> NativeMethods.GetFocus() Then Exit Sub
+        If IgnoreWindowselectchange OrElse BusyMagicReplace OrElse BusyRemoveShading OrElse BusyComp OrElse BusyUndo OrElse BusyBackandForth OrElse BusySelectChange OrElse KeyBufferEnable OrElse ActiveWindowHandle <> NativeMethods.GetFocus() Then Exit Sub
         Try
             Dim Start As Integer = objSelect.Start
             Dim [End] As Integer = objSelect.End

@@ -35,9 +35,9 @@ Partial Module Definition
         Dim 旧クレーム文字           As String = クレーム文字
 
         If 並列処理する Then
-            If eventA = False AndAlso eventB = False AndAlso eventC = False AndAlso eventD = False AndAlso eventE = False Then
+            If 書類範囲取得中 = False AndAlso 図面文字取得中 = False AndAlso クレーム範囲取得中 = False AndAlso 見出し範囲取得中 = False AndAlso eventE = False Then
                 Dim t1 = Task.Run(Sub()
-                                      eventA = True
+                                      書類範囲取得中 = True
                                       Dim 書類名 As 書類名() = 書類名リストを取得する()
 
                                       Try
@@ -66,31 +66,31 @@ Partial Module Definition
                                       Catch
                                           明細書前段範囲 = 旧明細書前段範囲
                                       End Try
-                                      eventA = False
+                                      書類範囲取得中 = False
                                   End Sub)
 
                 Dim t2 = Task.Run(Sub()
-                                      eventB = True
+                                      図面文字取得中 = True
                                       Try
                                           図面文字 = 図面の説明文字を取得する()
                                       Catch
                                           図面文字 = 図面の説明文字
                                       End Try
-                                      eventB = False
+                                      図面文字取得中 = False
                                   End Sub)
 
                 Dim t3 = Task.Run(Sub()
-                                      eventC = True
+                                      クレーム範囲取得中 = True
                                       Try
                                           クレーム範囲 = クレーム範囲を取得する()
                                       Catch
                                           クレーム範囲 = 旧クレーム範囲
                                       End Try
-                                      eventC = False
+                                      クレーム範囲取得中 = False
                                   End Sub)
 
                 Dim t4 = Task.Run(Sub()
-                                      eventD = True
+                                      見出し範囲取得中 = True
                                       Try
                                           課題解決手段範囲 = 文書範囲を取得する(Definition.課題を解決するための手段先頭群)
                                       Catch
@@ -111,7 +111,7 @@ Partial Module Definition
                                       Catch
                                           課題範囲 = 旧課題範囲
                                       End Try
-                                      eventD = False
+                                      見出し範囲取得中 = False
                                   End Sub)
 
 

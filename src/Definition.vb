@@ -115,7 +115,7 @@ Partial Module Definition
     Friend ShortWindow As Form小ウィンドウ
     Friend LargeWindow As Form大ウィンドウ
     Friend WindowIncrease As Boolean = True
-    Friend ActiveWindowHndle As IntPtr
+    Friend ActiveWindowHandle As IntPtr
     ''' <summary>
     ''' ActHook holds one of these three values. 0 means no hook is active.
     ''' </summary>
@@ -124,7 +124,7 @@ Partial Module Definition
     Friend objKeyhook As KeyHook
     Friend objMousehook As MouseHook
     Friend objInit As Init
-    Friend event1 As Boolean, event2 As Boolean, event3 As Boolean, event4 As Boolean, event5 As Boolean, eventA As Boolean, eventB As Boolean, eventC As Boolean, eventD As Boolean, eventE As Boolean, eventF As Boolean, eventG As Boolean
+    Friend 管理パラメータ取得中 As Boolean, キーワードリスト取得中 As Boolean, event3 As Boolean, event4 As Boolean, event5 As Boolean, 書類範囲取得中 As Boolean, 図面文字取得中 As Boolean, クレーム範囲取得中 As Boolean, 見出し範囲取得中 As Boolean, eventE As Boolean, eventF As Boolean, eventG As Boolean
     Friend Const 正規ひらがな = "[ぁ-ん]"
     ''' <summary>
     ''' This is a code-point range, so kanji that sort after 鶴 are not matched by this pattern or by

@@ -76,7 +76,7 @@ Friend Class KeyHook
             KeyCounter += 1
             Return 取る(Key)
         End If
-        If Not RunAssist OrElse ActiveWindowHndle <> NativeMethods.GetFocus() Then Return False
+        If Not RunAssist OrElse ActiveWindowHandle <> NativeMethods.GetFocus() Then Return False
         ' Where the caret was before the key: 削除中処理, DoAssist and 矢印を処理する compare with it.
         If Not Repeated Then 一つ前の選択位置 = objSelect.End
         Dim Handler As Action = Nothing
@@ -113,7 +113,7 @@ Friend Class KeyHook
     ''' </summary>
     Private Function 離した(Key As Keys) As Boolean
         If 取ったキー.Remove(Key) Then Return True
-        If Not RunAssist OrElse ActiveWindowHndle <> NativeMethods.GetFocus() OrElse 押されている(Keys.ControlKey) OrElse 押されている(Keys.Menu) Then Return False
+        If Not RunAssist OrElse ActiveWindowHandle <> NativeMethods.GetFocus() OrElse 押されている(Keys.ControlKey) OrElse 押されている(Keys.Menu) Then Return False
         Select Case Key
             Case Keys.Left, Keys.Up, Keys.Right, Keys.Down, Keys.Back, Keys.Delete, Keys.Return, Keys.Space, Keys.ProcessKey,
                  Keys.D0 To Keys.Z, Keys.NumPad0 To Keys.Divide, Keys.Oem1 To Keys.Oem102

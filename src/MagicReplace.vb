@@ -9,8 +9,8 @@ Module MagicReplace
 
     Friend Sub StartMagicReplace()
         ' Runs only when the tracked document is the active one and the focused window handle
-        ' matches ActiveWindowHndle, so events from other windows are ignored.
-        If Definition.objDoc Is Nothing OrElse Not ReferenceEquals(Definition.objDoc, Definition.objApp.ActiveDocument) OrElse Definition.ActiveWindowHndle <> NativeMethods.GetFocus() Then Exit Sub
+        ' matches ActiveWindowHandle, so events from other windows are ignored.
+        If Definition.objDoc Is Nothing OrElse Not ReferenceEquals(Definition.objDoc, Definition.objApp.ActiveDocument) OrElse Definition.ActiveWindowHandle <> NativeMethods.GetFocus() Then Exit Sub
         ' Cleared first so the Nothing check further down reflects only this run's matches.
         ReplaceRanges = Nothing
         Definition.Currng = Definition.objSelect.Range
@@ -378,23 +378,23 @@ Module MagicReplace
         ExOriginalRange = Nothing
         RunMagicReplace = False
         Definition.RestoreOriginalText = ""
-        ' The refresh is skipped while any of the flags is set. Task1 and Task2 hold event1 and
-        ' event2 from their start until they finish.
-        If Definition.event1 OrElse
-           Definition.event2 OrElse
+        ' The refresh is skipped while any of the flags is set. Task1 and Task2 hold 管理パラメータ取得中 and
+        ' キーワードリスト取得中 from their start until they finish.
+        If Definition.管理パラメータ取得中 OrElse
+           Definition.キーワードリスト取得中 OrElse
            Definition.event3 OrElse
            Definition.event4 OrElse
            Definition.event5 Then Return
 
-        Definition.event1 = True
+        Definition.管理パラメータ取得中 = True
         Dim Task1 As Task = Task.Run(Sub()
                                          Try
                                              Definition.管理パラメータを取得する(False)
                                          Catch
                                          End Try
-                                         Definition.event1 = False
+                                         Definition.管理パラメータ取得中 = False
                                      End Sub)
-        Definition.event2 = True
+        Definition.キーワードリスト取得中 = True
         Dim Task2 As Task = Task.Run(Sub()
                                          Try
                                              If Not String.IsNullOrEmpty(NoRevDescriptionRange) Then
@@ -402,7 +402,7 @@ Module MagicReplace
                                              End If
                                          Catch
                                          End Try
-                                         Definition.event2 = False
+                                         Definition.キーワードリスト取得中 = False
                                      End Sub)
         ' No code follows the await, so the thread it resumes on does not matter.
         Await Task.WhenAll(Task1, Task2).ConfigureAwait(False)

@@ -6,7 +6,7 @@ Module MagicSelect
     Friend Sub MagicSelectStart()
 
         'アシスト実行中か、Word画面が選択されていない時は中止する（他のウインドウを操作していることがある）
-        If ActiveWindowHndle <> NativeMethods.GetFocus() Or BusyNav Or RunMagicSelect Then Exit Sub
+        If ActiveWindowHandle <> NativeMethods.GetFocus() Or BusyNav Or RunMagicSelect Then Exit Sub
 
         'MagicReplace実行中の場合
         If MagicReplace.RunMagicReplace Then

@@ -336,7 +336,7 @@ Friend Class Main
     End Sub
 
     Private Sub ウィンド分割ボタン_Click() Handles ウィンド分割ボタン.Click
-        Definition.WindowDivid()
+        Definition.WindowDivide()
     End Sub
 
     Private Sub ヘッダーフッターボタン_Click() Handles ヘッダーフッターボタン.Click

@@ -275,7 +275,7 @@ Public NotInheritable Class ThisAddIn
                 If objApp.ActiveWindow.DocumentMap = False Then
                     BusyNav = False
                 End If
-                ActiveWindowHndle = NativeMethods.GetFocus()
+                ActiveWindowHandle = NativeMethods.GetFocus()
                 Try
                     Dim WStart As Integer = Sel.Start
                     Dim [WEnd] As Integer = Sel.End

@@ -1,5 +1,5 @@
 ' Typing assist and mark mode, through the host's keyboard and mouse with
-' assist on. A click in the document comes first: it records the Word window (ActiveWindowHndle).
+' assist on. A click in the document comes first: it records the Word window (ActiveWindowHandle).
 ' The specification has no 【書類名】 lines (with them the add-in finds no specification range).
 Imports System.IO
 Imports System.Text.RegularExpressions
