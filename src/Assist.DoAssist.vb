@@ -296,8 +296,8 @@ JumpMB:
     ''' </summary>
     Friend Async Function 明細書から取得する(objStr As String, Optional 並列処理する As Boolean = True) As Task(Of Definition.Origin())
 
-        Dim b01() As Definition.Extraction = New Definition.Extraction(0) {}
-        Dim b02() As Definition.Extraction = New Definition.Extraction(0) {}
+        Dim 全抽出結果() As Definition.Extraction = New Definition.Extraction(0) {}
+        Dim ピボット() As Definition.Extraction = New Definition.Extraction(0) {}
         If String.IsNullOrEmpty(objStr) Then Return Nothing
         Dim str全長 As Integer = Len(objStr)
         Dim A改行 As Integer = InStr(1, objStr, vbCr, vbBinaryCompare)
@@ -306,7 +306,7 @@ JumpMB:
         ' scanned in one pass.
         If 並列処理する = False OrElse str全長 < 2000 OrElse A改行 = 0 Then
             Try
-                b01 = 明細書からキーワードを取得する(objStr)
+                全抽出結果 = 明細書からキーワードを取得する(objStr)
                 GoTo JumpMB
             Catch
                 Return Nothing
@@ -316,22 +316,22 @@ JumpMB:
 
         ' The split points are the sixth parts of the length, for example 6000 characters give
         ' 1000, 2000, 3000, 4000 and 5000, each then moved by 最後の改行に位置を合わせる.
-        Dim d01 As Integer = CInt(str全長 / 6)
-        Dim d02 As Integer = CInt(str全長 / 6 * 2)
-        Dim d03 As Integer = CInt(str全長 / 6 * 3)
-        Dim d04 As Integer = CInt(str全長 / 6 * 4)
-        Dim d05 As Integer = CInt(str全長 / 6 * 5)
-        d01 = 最後の改行に位置を合わせる(objStr, d01)
-        d02 = 最後の改行に位置を合わせる(objStr, d02)
-        d03 = 最後の改行に位置を合わせる(objStr, d03)
-        d04 = 最後の改行に位置を合わせる(objStr, d04)
-        d05 = 最後の改行に位置を合わせる(objStr, d05)
+        Dim 区切り位置1 As Integer = CInt(str全長 / 6)
+        Dim 区切り位置2 As Integer = CInt(str全長 / 6 * 2)
+        Dim 区切り位置3 As Integer = CInt(str全長 / 6 * 3)
+        Dim 区切り位置4 As Integer = CInt(str全長 / 6 * 4)
+        Dim 区切り位置5 As Integer = CInt(str全長 / 6 * 5)
+        区切り位置1 = 最後の改行に位置を合わせる(objStr, 区切り位置1)
+        区切り位置2 = 最後の改行に位置を合わせる(objStr, 区切り位置2)
+        区切り位置3 = 最後の改行に位置を合わせる(objStr, 区切り位置3)
+        区切り位置4 = 最後の改行に位置を合わせる(objStr, 区切り位置4)
+        区切り位置5 = 最後の改行に位置を合わせる(objStr, 区切り位置5)
 
         ' Each later slice starts at the previous split point, so the character at every split
         ' point goes to two adjacent slices.
         Dim t1 As Task(Of Definition.Extraction()) = Task.Run(Function() As Definition.Extraction()
                                                                   Try
-                                                                      Return 明細書からキーワードを取得する(Mid(objStr, 1, d01))
+                                                                      Return 明細書からキーワードを取得する(Mid(objStr, 1, 区切り位置1))
                                                                   Catch
                                                                       ' A failed slice gives a one-element array with a
                                                                       ' default entry instead of failing the whole scan.
@@ -342,7 +342,7 @@ JumpMB:
                                                               )
         Dim t2 As Task(Of Definition.Extraction()) = Task.Run(Function() As Definition.Extraction()
                                                                   Try
-                                                                      Return 明細書からキーワードを取得する(Mid(objStr, d01, d02 - d01))
+                                                                      Return 明細書からキーワードを取得する(Mid(objStr, 区切り位置1, 区切り位置2 - 区切り位置1))
                                                                   Catch
                                                                       Return New Definition.Extraction(0) {}
                                                                   End Try
@@ -351,7 +351,7 @@ JumpMB:
                                                               )
         Dim t3 As Task(Of Definition.Extraction()) = Task.Run(Function() As Definition.Extraction()
                                                                   Try
-                                                                      Return 明細書からキーワードを取得する(Mid(objStr, d02, d03 - d02))
+                                                                      Return 明細書からキーワードを取得する(Mid(objStr, 区切り位置2, 区切り位置3 - 区切り位置2))
                                                                   Catch
                                                                       Return New Definition.Extraction(0) {}
                                                                   End Try
@@ -360,7 +360,7 @@ JumpMB:
                                                               )
         Dim t4 As Task(Of Definition.Extraction()) = Task.Run(Function() As Definition.Extraction()
                                                                   Try
-                                                                      Return 明細書からキーワードを取得する(Mid(objStr, d03, d04 - d03))
+                                                                      Return 明細書からキーワードを取得する(Mid(objStr, 区切り位置3, 区切り位置4 - 区切り位置3))
                                                                   Catch
                                                                       Return New Definition.Extraction(0) {}
                                                                   End Try
@@ -369,7 +369,7 @@ JumpMB:
                                                               )
         Dim t5 As Task(Of Definition.Extraction()) = Task.Run(Function() As Definition.Extraction()
                                                                   Try
-                                                                      Return 明細書からキーワードを取得する(Mid(objStr, d04, d05 - d04))
+                                                                      Return 明細書からキーワードを取得する(Mid(objStr, 区切り位置4, 区切り位置5 - 区切り位置4))
                                                                   Catch
                                                                       Return New Definition.Extraction(0) {}
                                                                   End Try
@@ -378,7 +378,7 @@ JumpMB:
                                                               )
         Dim t6 As Task(Of Definition.Extraction()) = Task.Run(Function() As Definition.Extraction()
                                                                   Try
-                                                                      Return 明細書からキーワードを取得する(Mid(objStr, d05, Len(objStr) - d05 + 1))
+                                                                      Return 明細書からキーワードを取得する(Mid(objStr, 区切り位置5, Len(objStr) - 区切り位置5 + 1))
                                                                   Catch
                                                                       Return New Definition.Extraction(0) {}
                                                                   End Try
@@ -387,25 +387,25 @@ JumpMB:
                                                               )
         Await Task.WhenAll(t1, t2, t3, t4, t5, t6).ConfigureAwait(False)
 
-        Dim a01() As Definition.Extraction = t1.Result
-        Dim a02() As Definition.Extraction = t2.Result
-        Dim a03() As Definition.Extraction = t3.Result
-        Dim a04() As Definition.Extraction = t4.Result
-        Dim a05() As Definition.Extraction = t5.Result
-        Dim a06() As Definition.Extraction = t6.Result
+        Dim 抽出結果1() As Definition.Extraction = t1.Result
+        Dim 抽出結果2() As Definition.Extraction = t2.Result
+        Dim 抽出結果3() As Definition.Extraction = t3.Result
+        Dim 抽出結果4() As Definition.Extraction = t4.Result
+        Dim 抽出結果5() As Definition.Extraction = t5.Result
+        Dim 抽出結果6() As Definition.Extraction = t6.Result
         ' The upper bound equals the combined length, so there is one extra slot at the end, left
         ' at its default value.
-        b01 = New Definition.Extraction(a01.Length + a02.Length + a03.Length + a04.Length + a05.Length + a06.Length) {}
-        Array.Copy(a01, b01, a01.Length)
-        Array.Copy(a02, 0, b01, a01.Length, a02.Length)
-        Array.Copy(a03, 0, b01, a01.Length + a02.Length, a03.Length)
-        Array.Copy(a04, 0, b01, a01.Length + a02.Length + a03.Length, a04.Length)
-        Array.Copy(a05, 0, b01, a01.Length + a02.Length + a03.Length + a04.Length, a05.Length)
-        Array.Copy(a06, 0, b01, a01.Length + a02.Length + a03.Length + a04.Length + a05.Length, a06.Length)
+        全抽出結果 = New Definition.Extraction(抽出結果1.Length + 抽出結果2.Length + 抽出結果3.Length + 抽出結果4.Length + 抽出結果5.Length + 抽出結果6.Length) {}
+        Array.Copy(抽出結果1, 全抽出結果, 抽出結果1.Length)
+        Array.Copy(抽出結果2, 0, 全抽出結果, 抽出結果1.Length, 抽出結果2.Length)
+        Array.Copy(抽出結果3, 0, 全抽出結果, 抽出結果1.Length + 抽出結果2.Length, 抽出結果3.Length)
+        Array.Copy(抽出結果4, 0, 全抽出結果, 抽出結果1.Length + 抽出結果2.Length + 抽出結果3.Length, 抽出結果4.Length)
+        Array.Copy(抽出結果5, 0, 全抽出結果, 抽出結果1.Length + 抽出結果2.Length + 抽出結果3.Length + 抽出結果4.Length, 抽出結果5.Length)
+        Array.Copy(抽出結果6, 0, 全抽出結果, 抽出結果1.Length + 抽出結果2.Length + 抽出結果3.Length + 抽出結果4.Length + 抽出結果5.Length, 抽出結果6.Length)
 JumpMB:
         Try
-            b02 = ピボットを作成する(b01)
-            Return キーワードリストを作成する(b02)
+            ピボット = ピボットを作成する(全抽出結果)
+            Return キーワードリストを作成する(ピボット)
         Catch
             Return Nothing
         End Try

@@ -75,7 +75,7 @@ Module MagicReplace
 
         ' A trailing paragraph mark is kept out of the term but stays inside ExOriginalRange, and
         ' the caret is moved in front of it.
-        If Definition.objDoc.Range(SelectionEnd - 1, SelectionEnd).Text = Chr(13) Then
+        If Definition.objDoc.Range(SelectionEnd - 1, SelectionEnd).Text = vbCr Then
             OriginalRange = Definition.objDoc.Range(SelectionStart, SelectionEnd - 1)
             ExOriginalRange = Definition.objDoc.Range(SelectionStart - 1, SelectionEnd)
             Definition.objSelect.Collapse(WdCollapseDirection.wdCollapseEnd)
@@ -157,7 +157,7 @@ Module MagicReplace
         End If
         OriginalRangeを再定義する()
         ' The mode ends when a line break was just typed or the caret has left ExOriginalRange.
-        If (改行された AndAlso Definition.objDoc.Range(Definition.選択位置 - 1, Definition.選択位置).Text = Chr(13)) OrElse
+        If (改行された AndAlso Definition.objDoc.Range(Definition.選択位置 - 1, Definition.選択位置).Text = vbCr) OrElse
            Definition.選択位置 < ExOriginalRange.Start OrElse Definition.選択位置 >= ExOriginalRange.End Then
             EndMagicReplace(改行された)
             Exit Sub
